@@ -1,0 +1,43 @@
+using System;
+using System.Data.SqlClient;
+using SQLDumper.Resources;
+
+namespace SQLDumper.Templates
+{
+    public class ConnectionDef
+    {
+        private string authMethodDescription;
+
+        public ConnectionDef()
+        {
+            SqlInfo = new Core.Dynamic.SqlServerInfo();
+        }
+
+        public Bririvo.Core.Types.AuthenticationMethod AuthMethod { get; set; }
+
+        public String AuthMethodDescription
+        {
+            get { return authMethodDescription; }
+            set
+            {
+                authMethodDescription = value;
+                switch (authMethodDescription)
+                {
+                    case "SQL Server Authentication": AuthMethod = Bririvo.Core.Types.AuthenticationMethod.SqlServer; break;
+                    case "Windows Authentication": AuthMethod = Bririvo.Core.Types.AuthenticationMethod.WindowsServer; break;
+                    default: throw new ApplicationException(Language.Errors_InvalidAuthMethod);
+                }
+            }
+        }
+
+        public String Server { get; set; }
+
+        public String Database { get; set; }
+
+        public String Username { get; set; }
+
+        public String Password { get; set; }
+
+        public Core.Dynamic.SqlServerInfo SqlInfo { get; set; }
+    }
+}
