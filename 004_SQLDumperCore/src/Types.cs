@@ -52,10 +52,10 @@ namespace SQLDumper.Core
 			/// <summary>
 			/// These values are not in size order. Conversion is left to Convertor.ConvertToBytes.
 			/// </summary>
-			MBytes,
-			KBytes,
-			GBytes,
-			TBytes,
+			MegaBytes,
+			KiloBytes,
+			GigaBytes,
+			TeraBytes,
 			Bytes,
 		}
 

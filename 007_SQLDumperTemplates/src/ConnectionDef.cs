@@ -23,8 +23,8 @@ namespace SQLDumper.Templates
                 authMethodDescription = value;
                 switch (authMethodDescription)
                 {
-                    case "SQL Server Authentication": AuthMethod = Bririvo.Core.Types.AuthenticationMethod.SqlServer; break;
-                    case "Windows Authentication": AuthMethod = Bririvo.Core.Types.AuthenticationMethod.WindowsServer; break;
+                    case "SQL Server Authentication": AuthMethod = Bririvo.Core.Types.AuthenticationMethod.SQLServer; break;
+                    case "Windows Authentication": AuthMethod = Bririvo.Core.Types.AuthenticationMethod.Windows; break;
                     default: throw new ApplicationException(Language.Errors_InvalidAuthMethod);
                 }
             }

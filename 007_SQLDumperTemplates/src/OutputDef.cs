@@ -2,7 +2,7 @@ namespace SQLDumper.Templates
 {
     using System;
     using System.Text;
-    using Bririvo.Core.Types;
+    using static Bririvo.Core.Types;
 
     public class OutputDef
     {

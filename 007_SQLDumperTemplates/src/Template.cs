@@ -1,7 +1,7 @@
 using System;
 using System.Xml;
 using Bririvo.Utilities;
-using Bririvo.Core.Types;
+using static Bririvo.Core.Types;
 using SQLDumper.Core.Commons;
 using SQLDumper.Core.Structure;
 using SQLDumper.Resources;
@@ -219,10 +219,10 @@ namespace SQLDumper.Templates
                 switch (ConnDef.AuthMethodDescription)
                 {
                     case "SQL Server Authentication":
-                        ConnDef.AuthMethod = AuthenticationMethod.SqlServer;
+                        ConnDef.AuthMethod = AuthenticationMethod.SQLServer;
                         break;
                     case "Windows Authentication":
-                        ConnDef.AuthMethod = AuthenticationMethod.WindowsServer;
+                        ConnDef.AuthMethod = AuthenticationMethod.Windows;
                         break;
                     default: throw new Exception("Invalid Authentication Method");
                 }

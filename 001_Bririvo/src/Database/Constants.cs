@@ -12,5 +12,12 @@ namespace Bririvo.Database
 
         public static DateTime SqlDateTimeMinValue { get { return sqlDateTimeMinValue; } }
         public static DateTime SqlDateTimeMaxValue { get { return sqlDateTimeMaxValue; } }
+
+        /// <summary>
+        /// Separa os lotes de um script: GO numa linha só
+        /// </summary>
+        public static readonly string RegisterSeparator = "GO" + Environment.NewLine;
+
+        public const string FileExtension = ".sql";
     }
 }

@@ -65,7 +65,7 @@ namespace SQLDumper.Core.Commons
                 case Bririvo.Core.Types.EncodingTypes.Unicode:
                     encod = Encoding.Unicode;
                     break;
-                case Bririvo.Core.Types.EncodingTypes.UTF8:
+                case Bririvo.Core.Types.EncodingTypes.UTFEight:
                     encod = Encoding.UTF8;
                     break;
                 case Bririvo.Core.Types.EncodingTypes.Other:

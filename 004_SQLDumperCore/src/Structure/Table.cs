@@ -74,6 +74,11 @@ namespace SQLDumper.Core.Structure
 
 		public long NumberOfRowsToDump { get; set; }
 
+		/// <summary>
+		/// Place of the table in the dependency order (referenced tables first).
+		/// </summary>
+		public long OrderId { get; set; }
+
 		public void AddColumn(string columnName, int orderId, string type, string constraintType, bool isIdentity, string collation)
 		{
 			Column c = null;
