@@ -11,20 +11,20 @@ Module Functions
 
         Dim nOuter As Integer = nLower + 1
         Dim nInner As Integer = nUpper
-        Dim Pivot As Dumper.Info.Table = CType(szArray(nLower), Dumper.Info.Table)
-        Dim temp As Dumper.Info.Table
+        Dim Pivot As Core.Structure.Table = CType(szArray(nLower), Core.Structure.Table)
+        Dim temp As Core.Structure.Table
 
         While (nOuter <= nInner)
             While (nOuter <= nInner) AndAlso _
-                  CType(szArray(nOuter), Dumper.Info.Table).OrderId <= Pivot.OrderId
+                  CType(szArray(nOuter), Core.Structure.Table).OrderId <= Pivot.OrderId
                 nOuter += 1
             End While
             While (nOuter <= nInner) AndAlso _
-                  CType(szArray(nInner), Dumper.Info.Table).OrderId > Pivot.OrderId
+                  CType(szArray(nInner), Core.Structure.Table).OrderId > Pivot.OrderId
                 nInner -= 1
             End While
             If (nOuter < nInner) Then
-                temp = CType(szArray(nOuter), Dumper.Info.Table)
+                temp = CType(szArray(nOuter), Core.Structure.Table)
                 szArray(nOuter) = szArray(nInner)
                 szArray(nInner) = temp
                 nOuter += 1
@@ -32,7 +32,7 @@ Module Functions
             End If
         End While
         ' The pivot swaps into nInner, the last slot holding an OrderId at or below it.
-        temp = CType(szArray(nLower), Dumper.Info.Table)
+        temp = CType(szArray(nLower), Core.Structure.Table)
         szArray(nLower) = szArray(nInner)
         szArray(nInner) = temp
         Return nInner

@@ -75,8 +75,8 @@ Partial Public Class Main
                 If XMLElem.HasChildNodes Then
                     Dim Item As XmlNode
                     Dim attr As XmlAttribute
-                    Dim mytable As Dumper.Info.Table
-                    Dim mycolumn As Dumper.Info.Column
+                    Dim mytable As Core.Structure.Table
+                    Dim mycolumn As Core.Structure.Column
                     Dim child As Xml.XmlElement
 
                     '**** Tables ****
@@ -85,7 +85,7 @@ Partial Public Class Main
                             ' The first attribute of each node is taken as the object name,
                             ' whatever that attribute is called.
                             attr = Item.Attributes(0)
-                            mytable = FindTableInfo(Dumper.General.Chars.FilterOwner(attr.Value))
+                            mytable = FindTableInfo(Core.Commons.Filter.UnsetBrackets(attr.Value))
                             ' Only entries with an ID above zero are restored; other names are
                             ' skipped.
                             If mytable.ID > 0 Then
@@ -113,7 +113,7 @@ Partial Public Class Main
                         For Each Item In XMLElem.Item("views").ChildNodes
                             ' Views follow the same rules as tables above.
                             attr = Item.Attributes(0)
-                            mytable = FindViewInfo(Dumper.General.Chars.FilterOwner(attr.Value))
+                            mytable = FindViewInfo(Core.Commons.Filter.UnsetBrackets(attr.Value))
                             If mytable.ID > 0 Then
                                 mytable.Checked = True
                                 For Each mycolumn In mytable.Columns
@@ -206,7 +206,7 @@ Partial Public Class Main
 #Region "Menu"
 
 
-    Private Sub ExitToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub ExitToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ExitToolStripMenuItem.Click
         Application.Exit()
     End Sub
 
@@ -222,7 +222,7 @@ Partial Public Class Main
             ' Items are therefore added in reverse order.
             Dim lst_count As Integer = lst_tabelas.Items.Count() - 1
             Dim item As String
-            Dim table As Dumper.Info.Table
+            Dim table As Core.Structure.Table
             While lst_count >= 0
                 item = CStr(lst_tabelas.Items(lst_count))
                 table = FindTableInfo(item)
@@ -249,12 +249,12 @@ Partial Public Class Main
         Catch
         End Try
     End Sub
-    Private Sub AboutAuthorToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub AboutAuthorToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles AboutAuthorToolStripMenuItem.Click
 
         About.Show()
     End Sub
 
-    Private Sub CheckForUpdatesToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub CheckForUpdatesToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles CheckForUpdatesToolStripMenuItem.Click
         CheckForUpdates()
 
     End Sub
@@ -277,10 +277,10 @@ Partial Public Class Main
 
             Application.DoEvents()
             lbl_check_update.ForeColor = Color.Red
-            stat1.Items(0).Status = StatusLabel.StatusItem.CurrentStatus.Busy
-            stat1.Items(1).Status = StatusLabel.StatusItem.CurrentStatus.Stopped
-            stat1.Items(2).Status = StatusLabel.StatusItem.CurrentStatus.Stopped
-            stat1.Items(3).Status = StatusLabel.StatusItem.CurrentStatus.Stopped
+            stat1.Items(0).Status = StatusLabel.StatusItem.CurrentStatus.Performing
+            stat1.Items(1).Status = StatusLabel.StatusItem.CurrentStatus.Waiting
+            stat1.Items(2).Status = StatusLabel.StatusItem.CurrentStatus.Waiting
+            stat1.Items(3).Status = StatusLabel.StatusItem.CurrentStatus.Waiting
             flpanel.Refresh()
 
             Try
@@ -297,10 +297,10 @@ Partial Public Class Main
                 Exit Sub
             End Try
 
-            stat1.Items(0).Status = StatusLabel.StatusItem.CurrentStatus.Complete
-            stat1.Items(1).Status = StatusLabel.StatusItem.CurrentStatus.Busy
-            stat1.Items(2).Status = StatusLabel.StatusItem.CurrentStatus.Stopped
-            stat1.Items(3).Status = StatusLabel.StatusItem.CurrentStatus.Stopped
+            stat1.Items(0).Status = StatusLabel.StatusItem.CurrentStatus.Success
+            stat1.Items(1).Status = StatusLabel.StatusItem.CurrentStatus.Performing
+            stat1.Items(2).Status = StatusLabel.StatusItem.CurrentStatus.Waiting
+            stat1.Items(3).Status = StatusLabel.StatusItem.CurrentStatus.Waiting
             flpanel.Refresh()
 
             Try
@@ -315,10 +315,10 @@ Partial Public Class Main
 
             MyStream = MyWebResponse.GetResponseStream
 
-            stat1.Items(0).Status = StatusLabel.StatusItem.CurrentStatus.Complete
-            stat1.Items(1).Status = StatusLabel.StatusItem.CurrentStatus.Complete
-            stat1.Items(2).Status = StatusLabel.StatusItem.CurrentStatus.Busy
-            stat1.Items(3).Status = StatusLabel.StatusItem.CurrentStatus.Stopped
+            stat1.Items(0).Status = StatusLabel.StatusItem.CurrentStatus.Success
+            stat1.Items(1).Status = StatusLabel.StatusItem.CurrentStatus.Success
+            stat1.Items(2).Status = StatusLabel.StatusItem.CurrentStatus.Performing
+            stat1.Items(3).Status = StatusLabel.StatusItem.CurrentStatus.Waiting
             flpanel.Refresh()
 
             Try
@@ -335,10 +335,10 @@ Partial Public Class Main
                 Exit Sub
             End Try
 
-            stat1.Items(0).Status = StatusLabel.StatusItem.CurrentStatus.Complete
-            stat1.Items(1).Status = StatusLabel.StatusItem.CurrentStatus.Complete
-            stat1.Items(2).Status = StatusLabel.StatusItem.CurrentStatus.Complete
-            stat1.Items(3).Status = StatusLabel.StatusItem.CurrentStatus.Busy
+            stat1.Items(0).Status = StatusLabel.StatusItem.CurrentStatus.Success
+            stat1.Items(1).Status = StatusLabel.StatusItem.CurrentStatus.Success
+            stat1.Items(2).Status = StatusLabel.StatusItem.CurrentStatus.Success
+            stat1.Items(3).Status = StatusLabel.StatusItem.CurrentStatus.Performing
             flpanel.Refresh()
 
             MyVersion = Functions.Version()
@@ -351,10 +351,10 @@ Partial Public Class Main
                 End If
             End If
 
-            stat1.Items(0).Status = StatusLabel.StatusItem.CurrentStatus.Complete
-            stat1.Items(1).Status = StatusLabel.StatusItem.CurrentStatus.Complete
-            stat1.Items(2).Status = StatusLabel.StatusItem.CurrentStatus.Complete
-            stat1.Items(3).Status = StatusLabel.StatusItem.CurrentStatus.Complete
+            stat1.Items(0).Status = StatusLabel.StatusItem.CurrentStatus.Success
+            stat1.Items(1).Status = StatusLabel.StatusItem.CurrentStatus.Success
+            stat1.Items(2).Status = StatusLabel.StatusItem.CurrentStatus.Success
+            stat1.Items(3).Status = StatusLabel.StatusItem.CurrentStatus.Success
             flpanel.Refresh()
 
             Try
@@ -384,18 +384,18 @@ Partial Public Class Main
 
 #Region "Labels and Listboxes"
 
-    Private Sub Details_Clicked(ByVal sender As System.Object, ByVal e As System.Windows.Forms.LinkLabelLinkClickedEventArgs)
+    Private Sub Details_Clicked(ByVal sender As System.Object, ByVal e As System.Windows.Forms.LinkLabelLinkClickedEventArgs) Handles Details.LinkClicked
         MessageBox.Show(Me.CheckUpdate_ExceptionErrorMessage, My.Application.Info.Title, MessageBoxButtons.OK, MessageBoxIcon.None)
     End Sub
-    Private Sub lnkAlterMethod_LinkClicked(ByVal sender As System.Object, ByVal e As System.Windows.Forms.LinkLabelLinkClickedEventArgs)
+    Private Sub lnkAlterMethod_LinkClicked(ByVal sender As System.Object, ByVal e As System.Windows.Forms.LinkLabelLinkClickedEventArgs) Handles lnkAlterMethod.LinkClicked
         ' Opens the check page with this build's version in the query string.
         Process.Start("http://www.bririvo.example/check_version.php?version=" + Functions.Version())
     End Sub
 
-    Private Sub btnClosePanel_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub btnClosePanel_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnClosePanel.Click
         flpanel.Visible = False
     End Sub
-    Private Sub lst_tabelas_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub lst_tabelas_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles lst_tabelas.Click, lst_final.Click
         Dim tmplistbox As ListBox
         tmplistbox = CType(sender, ListBox)
         Try
@@ -405,14 +405,14 @@ Partial Public Class Main
         Catch
         End Try
     End Sub
-    Private Sub lst_tabelas_LostFocus(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub lst_tabelas_LostFocus(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles lst_tabelas.LostFocus, lst_final.LostFocus
         setTableNameToolTipOriginal()
     End Sub
     Public Sub setTableNameToolTipOriginal()
         lblTableName.Text = "Click to see table fullname"
     End Sub
 
-    Private Sub lst_views_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub lst_views_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles lst_views.Click, lst_v_final.Click
         Dim tmplistbox As ListBox
         tmplistbox = CType(sender, ListBox)
         Try
@@ -422,7 +422,7 @@ Partial Public Class Main
         Catch
         End Try
     End Sub
-    Private Sub lst_views_LostFocus(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub lst_views_LostFocus(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles lst_views.LostFocus, lst_v_final.LostFocus
         setViewNameToolTipOriginal()
     End Sub
     Public Sub setViewNameToolTipOriginal()
@@ -470,7 +470,7 @@ Partial Public Class Main
     ''' <summary>
     ''' Returns the form to its unconnected state and clears every list.
     ''' </summary>
-    Private Sub btn_disconnect_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub btn_disconnect_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btn_disconnect.Click
         btn_disconnect.Visible = False
         btn_connect.Visible = True
         cmb_db.Text = "Select a database ..."
@@ -512,13 +512,13 @@ Partial Public Class Main
     End Sub
 
 
-    Private Sub CheckForUpdatesStartupToolStripMenuItem1_Click(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub CheckForUpdatesStartupToolStripMenuItem1_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles CheckForUpdatesStartupToolStripMenuItem1.Click
         ' The value is persisted through My.Settings and saved at shutdown when
         ' SaveMySettingsOnExit is set.
         My.Settings.CheckForUpdate = CheckForUpdatesStartupToolStripMenuItem1.Checked
     End Sub
 
-    Private Sub cmbEncoding_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub cmbEncoding_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmbEncoding.SelectedIndexChanged
         Dim combo As ComboBox = CType(sender, ComboBox)
         ' The combo item order must match Dumper.Types.EncodingTypes, because indices are compared
         ' with its values.

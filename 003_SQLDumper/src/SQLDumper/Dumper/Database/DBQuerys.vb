@@ -395,20 +395,21 @@ Namespace SQLDumper.Dumper.Database
 
         ''' <summary>
         ''' Turns the checked tables into the XML id list for GetOrdererTables and returns the batch
-        ''' text, not its result. Every item must be an Info.Table. Any error is shown in a message
-        ''' box and "" is returned, so callers must treat an empty string as failure.
+        ''' text, not its result. Every item must be a Core.Structure.Table. Any error is shown in a
+        ''' message box and "" is returned, so callers must treat an empty string as failure.
         ''' </summary>
         Public Shared Function SortTableSequence(ByVal chkTable As ArrayList) As String
-            Dim XmlItemList As New General.XMLItemList
+            Dim XmlItemList As New Core.Structure.XmlItemList
 
             Try
                 ' The loop runs from 1 to Count and reads chkTable(i - 1), so an empty list adds
                 ' no items.
                 For i As Integer = 1 To chkTable.Count
-                    Dim tbl As Info.Table = CType(chkTable(i - 1), Info.Table)
+                    Dim tbl As Core.Structure.Table = CType(chkTable(i - 1), Core.Structure.Table)
                     XmlItemList.AddItem(tbl.ID.ToString)
                 Next
 
+                XmlItemList.NoMoreItems()
                 Dim return_tbls As String = GetOrdererTables(XmlItemList.ToString)
 
                 Return return_tbls
