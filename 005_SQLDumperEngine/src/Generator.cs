@@ -1,11 +1,10 @@
 namespace SQLDumper.Engine
 {
     using SQLDumper.Core.Dynamic;
-    using SQLDumper.Core.Environment;
     using SQLDumper.Core.Flush;
     using SQLDumper.Core.Helpers;
     using SQLDumper.Core.Structure;
-    using SQLDumper.Core.Types;
+    using static SQLDumper.Core.Types;
     using SQLDumper.Engine.Entities;
     using SQLDumper.Engine.Exceptions;
     using SqlDatabase = System.Data.SqlClient;
@@ -307,7 +306,7 @@ namespace SQLDumper.Engine
                     // Any behaviour other than plain insert needs a primary key to match existing
                     // rows, so a table without one is stopped here and reported through the error
                     // event.
-                    if (!this.CurrentTemplate.ScriptOptDef.ExecutingBehaviour.Equals(ScriptingOptionsDef.ScriptingBehaviour.Insert) && !sqlQueryInfo.HasPrimaryKey)
+                    if (!this.CurrentTemplate.ScriptOptDef.ExecutingBehaviour.Equals(ScriptingOptionsDef.ScriptingBehaviour.AddAllRecords) && !sqlQueryInfo.HasPrimaryKey)
                     {
                         throw new Exception(string.Format("Table {0} must have a primary key", ti.BigName));
                     }
@@ -368,10 +367,9 @@ namespace SQLDumper.Engine
                             commentBuffer.Append(sqlQueryInfo.InsertIntoStatement + "VALUES (" + dr[0] + ")" + Environment.NewLine);
                         }
 
-                        // A separator follows every Nth statement but never the first one. With N
-                        // = 100, separators come after the statements counted 100, 200 and so on,
-                        // because the count is still the number before this row.
-                        if (this.CurrentTemplate.ScriptOptDef.SetGOEachNStatements > 0 && rowInsertedCount > 0 && rowInsertedCount % this.CurrentTemplate.ScriptOptDef.SetGOEachNStatements == 0)
+                        // A separator follows every Nth statement: with N = 100, the statements
+                        // 100, 200 and so on. The count is still the number before this row.
+                        if (this.CurrentTemplate.ScriptOptDef.SetGOEachNStatements > 0 && (rowInsertedCount + 1) % this.CurrentTemplate.ScriptOptDef.SetGOEachNStatements == 0)
                         {
                             commentBuffer.Append(Constants.RegisterSeparator);
                         }
@@ -597,7 +595,7 @@ namespace SQLDumper.Engine
                             commentBuffer.Append("VALUES (" + rowStatement + ")");
                             commentBuffer.Append(Environment.NewLine);
 
-                            if (this.CurrentTemplate.ScriptOptDef.SetGOEachNStatements > 0 && rowInsertedCount > 0 && rowInsertedCount % this.CurrentTemplate.ScriptOptDef.SetGOEachNStatements == 0)
+                            if (this.CurrentTemplate.ScriptOptDef.SetGOEachNStatements > 0 && (rowInsertedCount + 1) % this.CurrentTemplate.ScriptOptDef.SetGOEachNStatements == 0)
                             {
                                 commentBuffer.Append(Constants.RegisterSeparator);
                             }
@@ -789,15 +787,15 @@ namespace SQLDumper.Engine
                         {
                             switch (objColumn.Type)
                             {
-                                case SQL.Number:
+                                case SQL.Int:
                                     mscolumnValue = colValue.ToString().Replace(",", ".").Replace(System.Windows.Forms.Application.CurrentCulture.NumberFormat.CurrencyDecimalSeparator, ".");
                                     break;
 
-                                case SQL.Char:
+                                case SQL.String:
                                     mscolumnValue = "'" + colValue.ToString().Replace("'", "''") + "'";
                                     break;
 
-                                case SQL.NChar:
+                                case SQL.StringUnicode:
                                     mscolumnValue = "N'" + colValue.ToString().Replace("'", "''") + "'";
                                     break;
 
@@ -809,11 +807,11 @@ namespace SQLDumper.Engine
                                     mscolumnValue = CoreCommons.Commons.BinaryToHex((byte[])colValue);
                                     break;
 
-                                case SQL.Bit:
+                                case SQL.Boolean:
                                     mscolumnValue = Convert.ToInt32(Convert.ToBoolean(colValue)).ToString();
                                     break;
 
-                                case SQL.UniqueIdentifier:
+                                case SQL.GUID:
                                     mscolumnValue = "'" + colValue.ToString() + "'";
                                     break;
 
