@@ -1,7 +1,7 @@
 using System;
 using System.Windows.Forms;
 
-using Bririvo.Core.Types;
+using static Bririvo.Core.Types;
 using SQLDumper.UI.Resources;
 
 namespace SQLDumper.UI.Controls

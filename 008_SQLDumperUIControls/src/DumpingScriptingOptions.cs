@@ -1,6 +1,5 @@
 using SQLDumper.UI.Resources ;
 using SQLDumper.Templates ;
-using SQLDumper.Core.Types ;
 
 namespace SQLDumper.UI.Controls
 {
@@ -8,6 +7,7 @@ namespace SQLDumper.UI.Controls
 	using System.ComponentModel;
 	using System.Drawing;
 	using System.Windows.Forms;
+	using SizeType = SQLDumper.Core.Types.SizeType;
 
 
 	/// <summary>
@@ -423,11 +423,11 @@ namespace SQLDumper.UI.Controls
 				// Checked in this order, so if several boxes were ever checked together
 				// AddNewUpdateExisting wins. With none checked the result is AddAllRecords.
 				if (chkAddNewUpdateExistingRecords.Checked)
-					return ScriptingOptionsDef.ScriptingBehaviour.AddNewUpdateExisting ;
+					return ScriptingOptionsDef.ScriptingBehaviour.AddNewAndUpdateExistingRecords ;
 				else if (chkAddOnlyNewRecords.Checked)
-					return ScriptingOptionsDef.ScriptingBehaviour.AddOnlyNew ;
+					return ScriptingOptionsDef.ScriptingBehaviour.AddOnlyNewRecords ;
 				else if (chkOnlyUpdateRecords.Checked)
-					return ScriptingOptionsDef.ScriptingBehaviour.OnlyUpdateExisting ;
+					return ScriptingOptionsDef.ScriptingBehaviour.OnlyUpdateRecords ;
 				else
 					return ScriptingOptionsDef.ScriptingBehaviour.AddAllRecords ;
 			}
@@ -438,15 +438,15 @@ namespace SQLDumper.UI.Controls
 				// null is passed.
 				switch (value)
 				{
-					case ScriptingOptionsDef.ScriptingBehaviour.AddNewUpdateExisting:
+					case ScriptingOptionsDef.ScriptingBehaviour.AddNewAndUpdateExistingRecords:
 						chkAddNewUpdateExistingRecords.Checked = true ;
 						ChkAddNewUpdateExistingRecords_Click(null, null);
 						break;
-					case ScriptingOptionsDef.ScriptingBehaviour.AddOnlyNew:
+					case ScriptingOptionsDef.ScriptingBehaviour.AddOnlyNewRecords:
 						chkAddOnlyNewRecords.Checked = true ;
 						ChkAddOnlyNewRecords_Click(null, null) ;
 						break ;
-					case ScriptingOptionsDef.ScriptingBehaviour.OnlyUpdateExisting:
+					case ScriptingOptionsDef.ScriptingBehaviour.OnlyUpdateRecords:
 						chkOnlyUpdateRecords.Checked = true ;
 						ChkOnlyUpdateRecords_Click(null, null) ;
 						break ;

@@ -6,7 +6,7 @@ using System.Linq;
 using System.Windows.Forms;
 using SQLDumper.Core.Helpers;
 using SQLDumper.Core.Structure;
-using SQLDumper.Core.Types;
+using static SQLDumper.Core.Types;
 using Bririvo.Utilities;
 
 namespace SQLDumper.UI.Controls
@@ -275,17 +275,18 @@ namespace SQLDumper.UI.Controls
             System.Windows.Forms.CheckedListBox chkColumn)
         {
             Column colSelected = GetSelectedColumn(items, lstSelection,
-                chkColumnTableSelection);
+                chkColumn);
             if(colSelected != null)
             {
-                txtTableWhereClause.Text = colSelected.WhereClause;
+                bool view = chkColumn == chkColumnViewSelection;
+                (view ? txtViewWhereClause : txtTableWhereClause).Text = colSelected.WhereClause;
                 // NumericUpDown.Value throws ArgumentOutOfRangeException outside Minimum..Maximum,
                 // and the designer keeps the default range of 0 to 100, so OrderByIndex must stay
                 // within it.
-                nudTableOrderId.Value = colSelected.OrderByIndex;
+                (view ? nudViewOrderId : nudTableOrderId).Value = colSelected.OrderByIndex;
                 string orderString = Translator.OrderByDirectionToString(colSelected.OrderByDirection);
                 // An empty direction string shows as "ASC", so the combo always has a selection.
-                cmbTableOrderDirection.SelectedItem = (string.IsNullOrEmpty(orderString))? "ASC": orderString;
+                (view ? cmbViewOrderDirection : cmbTableOrderDirection).SelectedItem = (string.IsNullOrEmpty(orderString))? "ASC": orderString;
             }
         }
 
@@ -299,11 +300,15 @@ namespace SQLDumper.UI.Controls
         {
             Table tbSelected = Core.Commons.Find.Table(items, tableName);
             Column column = null;
+            // The flag stays set while the list is rebuilt, also when a nested selection handler
+            // has already cleared it, so adding checked items writes nothing back.
+            bool filling = fillingListBoxs;
+            fillingListBoxs = true;
             // An ID of zero or less is taken as "not found"; the result is used without a null
             // check.
             if (tbSelected.ID > 0)
             {
-                txtTop.Text = tbSelected.Top.ToString();
+                (chkLisbBox == chkColumnViewSelection ? txtTopView : txtTop).Text = tbSelected.Top.ToString();
                 chkLisbBox.Items.Clear();
                 for (int i = 0, lenCols = tbSelected.Columns.Count; i < lenCols; i++)
                 {
@@ -315,7 +320,10 @@ namespace SQLDumper.UI.Controls
                         EnableColumnOptions(items, lstSelected, chkLisbBox);
                     }
                 }
+                // Repainted as a whole: Mono can draw the last item added before its check mark is set.
+                chkLisbBox.Invalidate();
             }
+            fillingListBoxs = filling;
         }
 
         /// <summary>
@@ -485,8 +493,8 @@ namespace SQLDumper.UI.Controls
             for (int i = 0; i < item.Columns.Count; i++)
             {
                 item.Columns[i].WhereClause = string.Empty;
-                item.Columns[i].OrderByDirection = OrderByDirection.ASC;
-                item.Columns[i].OrderId = 0;
+                item.Columns[i].OrderByDirection = OrderByDirection.Ascending;
+                item.Columns[i].OrderByIndex = 0;
             }
         }
 
@@ -590,6 +598,11 @@ namespace SQLDumper.UI.Controls
             // Columns are rebuilt on every call, and only these three appear because
             // AutoGenerateColumns is off. Each DataPropertyName must match a TSqlQuery property
             // name, and the order the columns are added must match GridViewColumnIndex.
+            // Unbound first, so rebuilding the columns does not make the grid re-read the old list
+            // (after a row is deleted its current row would lie past the end).
+            this.gridViewCustomQueries.DataSource = null;
+            // Queries are added through the panel only, so the grid offers no empty new row.
+            this.gridViewCustomQueries.AllowUserToAddRows = false;
             this.gridViewCustomQueries.AutoGenerateColumns = false;
             this.gridViewCustomQueries.Columns.Clear();
 
@@ -641,7 +654,7 @@ namespace SQLDumper.UI.Controls
 
         private void BtnDelRow_Click(object sender, EventArgs e)
         {
-            if (gridViewCustomQueries.CurrentRow.Index >= 0)
+            if (gridViewCustomQueries.CurrentRow != null && gridViewCustomQueries.CurrentRow.Index >= 0)
             {
                 // The grid row index doubles as the SqlQueries index; this holds because the grid
                 // is bound to that list in order.

@@ -66,9 +66,16 @@ namespace SQLDumper
         private void OnDatabaseDisconnect(object sender, EventArgs e)
         {
             DisableControls(false);
-            // Disconnecting drops the whole template, including any loaded template file name and
-            // selection.
+            // Disconnecting drops the template's connection, any loaded template file name and the
+            // selection; the selector and the progress panel are emptied with it. The options
+            // shown are kept, so the next connection starts from them as the first one did.
             currentTemplate = new Template();
+            dumpingSelector1.Tables = currentTemplate.DataDef.Tables;
+            dumpingSelector1.Views = currentTemplate.DataDef.Views;
+            dumpingSelector1.SqlQueries = currentTemplate.DataDef.SqlQueries;
+            dumpingSelector1.FillInfo();
+            processStatus1.Stop();
+            FillTemplateFromControls();
         }
 
         private void OnDatabaseChange(object sender, EventArgs e)
@@ -264,10 +271,10 @@ namespace SQLDumper
         /// <summary>
         /// The Version constructor throws if the assembly version string is not a valid version.
         /// </summary>
-        private Version CurrentVersion()
+        private System.Version CurrentVersion()
         {
             AboutBox a = new AboutBox();
-            return new Version(a.AssemblyVersion);
+            return new System.Version(a.AssemblyVersion);
         }
 
         private string currentTitle()
@@ -285,7 +292,7 @@ namespace SQLDumper
         /// <summary>
         /// With executeClick false (no database) the progress panel is disabled as well; with true
         /// (a run in progress) the connector and menus are also locked so settings cannot change
-        /// mid-run.
+        /// mid-run, and Cancel shows over Execute.
         /// </summary>
         private void DisableControls(bool executeClick)
         {
@@ -300,6 +307,7 @@ namespace SQLDumper
             else
             {
                 sqlConnector1.Enabled = false;
+                btnCancelProcess.Visible = true;
                 this.fileToolStripMenuItem.Enabled = false;
                 this.toolsToolStripMenuItem.Enabled = false;
                 this.helpToolStripMenuItem.Enabled = false;
@@ -324,6 +332,7 @@ namespace SQLDumper
             else
             {
                 sqlConnector1.Enabled = true;
+                btnCancelProcess.Visible = false;
                 this.fileToolStripMenuItem.Enabled = true;
                 this.toolsToolStripMenuItem.Enabled = true;
                 this.helpToolStripMenuItem.Enabled = true;
@@ -339,6 +348,7 @@ namespace SQLDumper
             dumpingScriptingOptions1.InitializeLabels();
             dumpingSelector1.InitializeLabels();
             configOptions1.InitializeLabels();
+            processStatus1.InitializeLabels();
             // Only the exact culture name pt-PT counts as Portuguese; any other culture marks
             // English.
             if( System.Threading.Thread.CurrentThread.CurrentCulture.Name.Equals("pt-PT"))

@@ -63,7 +63,7 @@ namespace SQLDumper.UserControls
             // 
             this.dumpingScriptingOptions1.AlwaysInsertBrackets = false;
             this.dumpingScriptingOptions1.AlwaysInsertColumnName = false;
-            this.dumpingScriptingOptions1.ExecutingBehaviour = SQLDumper.Templates.ScriptingOptionsDef.ScriptingBehaviour.GenFileOnly;
+            this.dumpingScriptingOptions1.ExecutingBehaviour = SQLDumper.Templates.ScriptingOptionsDef.ScriptingBehaviour.AddAllRecords;
             this.dumpingScriptingOptions1.HeaderIncludesExecutionDate = true;
             this.dumpingScriptingOptions1.IgnoreTimeInDateTime = false;
             this.dumpingScriptingOptions1.Location = new System.Drawing.Point(1, 96);
@@ -107,7 +107,7 @@ namespace SQLDumper.UserControls
             this.dumpingOptions1.Name = "dumpingOptions1";
             this.dumpingOptions1.OutputDirPath = "";
             this.dumpingOptions1.OutputFileName = "";
-            this.dumpingOptions1.PredefinedEncoding = Bririvo.Core.Types.EncodingTypes.ANSI_ASCII;
+            this.dumpingOptions1.PredefinedEncoding = Bririvo.Core.Types.EncodingTypes.ANSIDefault;
             this.dumpingOptions1.Size = new System.Drawing.Size(802, 97);
             this.dumpingOptions1.TabIndex = 5;
             // 

@@ -95,13 +95,13 @@ namespace SQLDumper.UserControls
             configOp.FlushBufferFrequency = 750L;
 
             dumpingScriptingOptions1.OneFileByTable = false;
-            // Together with the Kb size type below, the default limit is 50 Kb.
+            // Together with the KiloBytes size type below, the default limit is 50 KB.
             dumpingScriptingOptions1.MaxFileSize = 50;
-            dumpingScriptingOptions1.FileSizeType = Core.Types.SizeType.Kb;
+            dumpingScriptingOptions1.FileSizeType = Core.Types.SizeType.KiloBytes;
             dumpingScriptingOptions1.AlwaysInsertColumnName = false;
             dumpingScriptingOptions1.SortTable = true;
             dumpingScriptingOptions1.HeaderIncludesExecutionDate = true;
-            dumpingScriptingOptions1.ExecutingBehaviour = Entities.ScriptingOptionsDef.ScriptingBehaviour.GenFileOnly;
+            dumpingScriptingOptions1.ExecutingBehaviour = Entities.ScriptingOptionsDef.ScriptingBehaviour.AddAllRecords;
             dumpingScriptingOptions1.SetIdentityOnOff = false;
             dumpingScriptingOptions1.SetNoCountOnOption = false;
             dumpingScriptingOptions1.IgnoreTimeInDateTime = false;
@@ -112,7 +112,7 @@ namespace SQLDumper.UserControls
             dumpingOptions1.Encoding = string.Empty;
             dumpingOptions1.OutputDirPath = string.Empty;
             dumpingOptions1.OutputFileName = string.Empty;
-            dumpingOptions1.PredefinedEncoding = Bririvo.Core.Types.EncodingTypes.ANSI_ASCII;
+            dumpingOptions1.PredefinedEncoding = Bririvo.Core.Types.EncodingTypes.ANSIDefault;
         }
 
         private void btnSetDefaultPrefs_Click(object sender, EventArgs e)
