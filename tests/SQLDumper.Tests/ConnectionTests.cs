@@ -4,6 +4,9 @@ using System.Linq;
 using Bririvo.Core;
 using Bririvo.Core.Sql;
 using Bririvo.Database;
+using SQLDumper.Core.Dynamic;
+using SQLDumper.Core.Structure;
+using SQLDumper.Templates;
 using Xunit;
 
 namespace SQLDumper.Tests
@@ -55,6 +58,23 @@ namespace SQLDumper.Tests
             SqlConnection conn = Connect.ToDatabase(Types.AuthenticationMethod.SQLServer, server.Server, server.Login, server.Password, "Sample");
             Assert.Throws<SqlException>(() => Operations.GetDataSet(conn, "DECLARE @n int SET @n = 1 SELECT @n"));
             Assert.Equal("Sample", Operations.GetScalar(conn, "SELECT DB_name()"));
+            Connect.Disconnect();
+        }
+
+        [Fact]
+        public void FillTablesViewsTabReadsTheCatalogAsTheSeedDeclaresIt()
+        {
+            var template = new Template();
+            template.ConnDef.SqlInfo = new SqlServerInfo(Connect.ToDatabase(Types.AuthenticationMethod.SQLServer, server.Server, server.Login, server.Password, "Sample"), "Sample");
+            Loading.FillTablesViewsTab(template);
+
+            Assert.Equal(new[] { "dbo.Customers", "dbo.Employees", "dbo.Order Lines", "dbo.Orders" }, template.DataDef.Tables.Select(t => t.BigName.Replace("[", "").Replace("]", "")));
+            Table customers = template.DataDef.Tables[0];
+            Assert.True(customers.IsIdentity);
+            Assert.Equal(
+                new[] { "1 CustomerId Int PrimaryKey True ", "2 Code String None False SQL_Latin1_General_CP1_CI_AS", "3 Name StringUnicode None False SQL_Latin1_General_CP1_CI_AS", "4 Email String None False SQL_Latin1_General_CP1_CI_AS", "5 Balance Int None False ", "6 Active Boolean None False ", "7 Created DateTime None False " },
+                customers.Columns.Select(c => c.OrderId + " " + c.Name + " " + c.Type + " " + c.ConstraintType + " " + c.IsIdentity + " " + c.Collation));
+            Assert.Equal("dbo.CustomerOrders", template.DataDef.Views.Single().BigName);
             Connect.Disconnect();
         }
     }
