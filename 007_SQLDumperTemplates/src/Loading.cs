@@ -48,6 +48,10 @@ namespace SQLDumper.Templates
                 dr = Operations.GetDataReader(currentTemplate.ConnDef.SqlInfo.CurrentConnection, DbQueries.GetAllViews(currentTemplate.ConnDef.SqlInfo.ServerVersion));
 
                 currentTemplate.DataDef.Views = ProcessInfo(dr, currentTemplate);
+                foreach (Table view in currentTemplate.DataDef.Views)
+                {
+                    view.Type = SQLDumper.Core.Types.TableType.View;
+                }
 
                 dr.Close();
                 dr = null;

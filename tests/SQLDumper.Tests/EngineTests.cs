@@ -226,6 +226,15 @@ namespace SQLDumper.Tests
         }
 
         [Fact]
+        public void AViewGetsIdentityInsertOnlyWithTheSetIdentityOption()
+        {
+            string script = Dump(NewTemplate(t => t.ScriptOptDef.SetIdentityOnOff = true, "dbo.CustomerOrders"));
+            Assert.Contains(NL + "-- `dbo.CustomerOrders`" + NL + "SET IDENTITY_INSERT dbo.CustomerOrders ON" + NL + "GO" + NL + "INSERT", script);
+            File.Delete(Path.Combine(dir, "Sample.sql"));
+            Assert.DoesNotContain("SET IDENTITY_INSERT", Dump(NewTemplate(null, "dbo.CustomerOrders")));
+        }
+
+        [Fact]
         public void CustomQueriesAreDumpedAndOnesThatChangeDataRefused()
         {
             Template t = NewTemplate(null);
