@@ -34,6 +34,9 @@ namespace SQLDumper.Tests
 
             DataSet databases = Connect.GetAllDatabases();
             Assert.Equal(new[] { "master", "Sample" }, databases.Tables[0].Rows.Cast<DataRow>().Select(r => (string)r["dbname"]));
+            Assert.Equal(ConnectionState.Open, conn.State);
+            Assert.Equal("master", Operations.GetScalar(string.Empty, "SELECT DB_name()", CommandType.Text));
+            Assert.Equal(ConnectionState.Open, conn.State);
             Connect.Disconnect();
         }
 

@@ -2,6 +2,8 @@ using System;
 using System.IO;
 using System.Linq;
 using System.Text;
+using System.Data.SqlClient;
+using Bririvo.Core.Sql;
 using Bririvo.Utilities;
 using SQLDumper.Core;
 using SQLDumper.Core.Commons;
@@ -64,6 +66,23 @@ namespace SQLDumper.Tests
             string secret = crypto.EncryptToBase64String("pässword'1", "k3y-of-eight");
             Assert.NotEqual("pässword'1", secret);
             Assert.Equal("pässword'1", crypto.DecryptFromBase64String(secret, "k3y-of-eight"));
+            Assert.Throws<FormatException>(() => crypto.DecryptFromBase64String("not base64", "k3y-of-eight"));
+            Assert.Throws<ArgumentOutOfRangeException>(() => crypto.EncryptToBase64String("pässword'1", "short"));
+        }
+
+        [Fact]
+        public void BuildConnectionStringKeepsAPasswordWithSeparatorsWhole()
+        {
+            var parsed = new SqlConnectionStringBuilder(Connect.BuildConnectionString(Bririvo.Core.Types.AuthenticationMethod.SQLServer, "127.0.0.1,14330", "sa", "pa;ss=1", "Sample"));
+            Assert.Equal("pa;ss=1", parsed.Password);
+            Assert.Equal("Sample", parsed.InitialCatalog);
+        }
+
+        [Fact]
+        public void CapitalizeUppercasesEachWordAndLeavesBlankTextEmpty()
+        {
+            Assert.Equal("Order Lines/Items", StringHelper.Capitalize("order LINES/items", System.Globalization.CultureInfo.InvariantCulture));
+            Assert.Equal(string.Empty, StringHelper.Capitalize("   "));
         }
     }
 }

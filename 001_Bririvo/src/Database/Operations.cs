@@ -150,14 +150,17 @@ namespace Bririvo.Database
         }
 
         /// <summary>
-        /// Disposing here also closes the shared connection when OpenConnection handed it back, so
-        /// the next call reopens it.
+        /// The shared connection that OpenConnection hands back stays open for the next call; only
+        /// another connection is disposed here.
         /// </summary>
         public static object GetScalar(string connectionString, string sqlStatement, Parameters parameterCol, CommandType type)
         {
             SqlConnection conn = GetConnection(connectionString);
             object result = GetScalar(conn, sqlStatement, parameterCol, type);
-            conn.Dispose();
+            if (conn != activeConnection)
+            {
+                conn.Dispose();
+            }
             return result;
         }
 
@@ -289,7 +292,10 @@ namespace Bririvo.Database
         {
             SqlConnection conn = GetConnection(connectionString);
             DataSet ds = GetDataSet(conn, sqlStatement, parameterCol, type);
-            conn.Dispose();
+            if (conn != activeConnection)
+            {
+                conn.Dispose();
+            }
             return ds;
         }
 
@@ -430,12 +436,15 @@ namespace Bririvo.Database
                 }
             }
 
-            // Only connections opened here are disposed; the transaction's connection must stay
-            // open until commit or rollback.
+            // Only connections opened here, other than the shared one, are disposed; the
+            // transaction's connection must stay open until commit or rollback.
             if (!transaction)
             {
                 cmd.Dispose();
-                conn.Dispose();
+                if (conn != activeConnection)
+                {
+                    conn.Dispose();
+                }
             }
 
             // When any output parameters exist, the collection is left undisposed so the caller

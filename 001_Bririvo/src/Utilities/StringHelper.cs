@@ -29,7 +29,7 @@ namespace Bririvo.Utilities
         /// <returns></returns>
         public static string Capitalize(string words, CultureInfo ci)
         {
-            if (words.Length == 0)
+            if (words.Trim().Length == 0)
             {
                 return string.Empty;
             }

@@ -11,14 +11,17 @@ namespace Bririvo.Core.Sql
     {
         public static string BuildConnectionString(Types.AuthenticationMethod authMethod, string serverName, string logOn, string password, string databaseName)
         {
-            string connectionString = string.Empty;
+            SqlConnectionStringBuilder connectionString = new SqlConnectionStringBuilder();
+            connectionString.DataSource = serverName;
+            connectionString.PersistSecurityInfo = false;
             switch (authMethod)
             {
                 case Types.AuthenticationMethod.SQLServer:
-                    connectionString = string.Format(CultureInfo.InvariantCulture, "Server={0};Persist Security Info=False;User ID={1};Password={2};", serverName, logOn, password);
+                    connectionString.UserID = logOn;
+                    connectionString.Password = password;
                     break;
                 case Types.AuthenticationMethod.Windows:
-                    connectionString = string.Format(CultureInfo.InvariantCulture, "Server={0};Persist Security Info=False;Integrated Security=SSPI;", serverName);
+                    connectionString.IntegratedSecurity = true;
                     break;
                 default:
                     throw new InvalidOperationException("A FAZER");
@@ -26,10 +29,10 @@ namespace Bririvo.Core.Sql
 
             if (!string.IsNullOrEmpty(databaseName))
             {
-                connectionString += string.Format(CultureInfo.InvariantCulture, "Initial Catalog={0}", databaseName);
+                connectionString.InitialCatalog = databaseName;
             }
 
-            return connectionString;
+            return connectionString.ConnectionString;
         }
 
         public static SqlConnection ToServer(Types.AuthenticationMethod authMethod, string serverName, string logOn, string password)
