@@ -301,6 +301,9 @@ namespace SQLDumper.Tests
             MainForm form = Open();
             Menu(form, "preferencesToolStripMenuItem");
             Preferences preferences = Ui.Find<Preferences>(Overlay(form), "Preferences");
+            // No server cached yet: the connector's own setting is still null.
+            ((System.Configuration.ApplicationSettingsBase)typeof(SqlConnector).Assembly.GetType("Bririvo.UI.Properties.Settings").GetProperty("Default").GetValue(null)).Reset();
+            Ui.Click(preferences, "btnResetAutoComplete");
             DumpingScriptingOptions scripting = Ui.Find<DumpingScriptingOptions>(preferences, "dumpingScriptingOptions1");
             scripting.OneFileByTable = true;
             scripting.MaxFileSize = 5;

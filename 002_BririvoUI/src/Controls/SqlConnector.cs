@@ -106,8 +106,11 @@ namespace Bririvo.UI.Controls
         ///                           with the new collection</param>
         public void ClearCachedServers(bool forceReload)
         {
-            Settings.Default.CachedServers.Clear();
-            Settings.Default.Save();
+            if (Settings.Default.CachedServers != null)
+            {
+                Settings.Default.CachedServers.Clear();
+                Settings.Default.Save();
+            }
 
             if (forceReload)
             {
@@ -308,7 +311,7 @@ namespace Bririvo.UI.Controls
                 try
                 {
                     Connect.ToDatabase(
-                        (AuthenticationMethod)Convert.ToInt32(this.authMethod.SelectedValue ?? 0),
+                        (AuthenticationMethod)this.authMethod.SelectedIndex,
                         this.serverName.Text, this.login.Text, this.password.Text,
                         this.dbSelector.SelectedValue.ToString());
                 }
