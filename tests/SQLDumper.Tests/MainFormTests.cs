@@ -168,6 +168,15 @@ namespace SQLDumper.Tests
             Assert.DoesNotContain("Ana Silva", employees);
             Assert.Equal("100 %", Ui.Find<Label>(form, "lbl_percent").Text);
             Assert.True(Ui.Find<Control>(form, "sqlConnector1").Enabled);
+
+            // A run that cannot start gives the window back as well.
+            DumpingOptions output = Ui.Find<DumpingOptions>(form, "dumpingOptions1");
+            output.PredefinedEncoding = Bririvo.Core.Types.EncodingTypes.Other;
+            output.Encoding = "no-such-encoding";
+            Ui.Click(form, "btnExecute");
+            Assert.True(Ui.Find<Button>(form, "btnExecute").Enabled);
+            Assert.True(Ui.Find<Control>(form, "sqlConnector1").Enabled);
+            Assert.True(form.MainMenuStrip.Items[0].Enabled);
         }
 
         [Fact]

@@ -9,8 +9,7 @@ Partial Public Class Main
 #Region "Load Settings"
     ''' <summary>
     ''' Restores a saved settings file into the form and reconnects. Any exception ends the load
-    ''' silently through the empty Catch, so the controls set before the failing step keep their new
-    ''' values.
+    ''' with its message shown, and the controls set before the failing step keep their new values.
     ''' </summary>
     Sub LoadSettings(ByVal filepath As String)
         Try
@@ -171,7 +170,8 @@ Partial Public Class Main
                     cmbEncoding.SelectedIndex = CInt(LoadAttrValue(XMLElem, "predefined"))
                 End If
             End If
-        Catch
+        Catch ex As Exception
+            ErrorMessage(ex.Message)
         End Try
     End Sub
     ''' <summary>
@@ -329,6 +329,7 @@ Partial Public Class Main
                 MyWebResponse.Close()
                 objReader.Close()
             Catch exeptionErr As Exception
+                MyWebResponse.Close()
                 ShowErrorMessage(exeptionErr.Message)
                 lbl_check_update.Text = "Receiving info failed."
                 btnClosePanel.Enabled = True
@@ -345,7 +346,7 @@ Partial Public Class Main
 
             ' An empty body leaves the label empty, yet it is still shown in green.
             If AvailableVersion <> "" Then
-                If AvailableVersion > MyVersion Then
+                If New System.Version(AvailableVersion.Trim) > New System.Version(MyVersion) Then
                     AvailableVersion = "There is a new version (" + AvailableVersion + ") " + Environment.NewLine + " available at http://www.bririvo.example/"
                 Else : AvailableVersion = "Your version is the Up to Date"
                 End If

@@ -240,6 +240,8 @@ namespace SQLDumper
         private void OpenControl(BaseUserControl uc)
         {
             uc.OnClose += OnCloseControl;
+            for (int i = pnlInclude.Controls.Count - 1; i >= 0; i--)
+                pnlInclude.Controls[i].Dispose();
             pnlInclude.Controls.Clear();
             pnlInclude.Controls.Add(uc);
             // Centres using the outer form size, borders included, and integer division truncates:
@@ -468,6 +470,7 @@ namespace SQLDumper
                 DisplayInfo(Language.Main_UnexpectedError + Environment.NewLine + ex.Message, DisplayTypes.Error);
                 if (currentTemplate.ConfigDef.EnableProgressStatus)
                     processStatus1.Stop();
+                EnableControls(true);
             }
             DisplayInfo(string.Empty, DisplayTypes.None);
         }

@@ -59,12 +59,13 @@ Namespace SQLDumper.Dumper.Database
         End Sub
 
         ''' <summary>
-        ''' An empty argument reopens with the string kept from an earlier call. Failures are not
-        ''' thrown: the message goes to ExceptionMessage and the connection field is set back to
-        ''' Nothing.
+        ''' An empty argument reopens with the string kept from an earlier call. A connection still
+        ''' open is closed first. Failures are not thrown: the message goes to ExceptionMessage and
+        ''' the connection field is set back to Nothing.
         ''' </summary>
         Public Sub Open(Optional ByVal connection_string As String = "")
             If connection_string.Length > 0 Then _conn_string = connection_string
+            CloseConnection()
             Select Case Provider
                 Case Types.Providers.SQLClient
                     _sql_conn = New SqlClient.SqlConnection(_conn_string)

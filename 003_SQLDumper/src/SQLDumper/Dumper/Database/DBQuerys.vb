@@ -130,6 +130,7 @@ Namespace SQLDumper.Dumper.Database
                     "                     (" & vbCrLf & _
                     "          IDToInsert int '@id'" & vbCrLf & _
                     "                       )" & vbCrLf & _
+                    "exec sp_xml_removedocument @xml_hndl" & vbCrLf & _
                     "DECLARE @order_id AS INT" & vbCrLf & _
                     "DECLARE @object_id AS INT" & vbCrLf & _
                     "DECLARE @id as INT" & vbCrLf & _
@@ -172,7 +173,7 @@ Namespace SQLDumper.Dumper.Database
                     "SELECT  rkeyid" & vbCrLf & _
                     "FROM sysforeignkeys " & vbCrLf & _
                     "WHERE rkeyid in (select id from @tbl WHERE order_id = 50000) " & vbCrLf & _
-                    "and fkeyid in (select id from @tbl WHERE order_id = 50000) " & vbCrLf & _
+                    "and fkeyid in (select id from @tbl WHERE order_id = 100000) " & vbCrLf & _
                     ")" & vbCrLf & _
                             vbCrLf & _
                     "/* 5000 -> têm fkeys em 0 para fkeys em 40000 */" & vbCrLf & _
