@@ -333,8 +333,7 @@ namespace SQLDumper.Engine
 
                     // Identity insert is turned on for tables only when the table has an identity
                     // column and the query asks for it. For views it follows the template option
-                    // instead. Only the table condition is matched by the identity-off step after
-                    // the loop.
+                    // instead. The identity-off step after the loop matches the same condition.
                     if ((ti.Type.Equals(TableType.Table) && ti.IsIdentity && sqlQueryInfo.InsertIdentityOnStatement) || (ti.Type.Equals(TableType.View) && this.CurrentTemplate.ScriptOptDef.SetIdentityOnOff))
                     {
                         this.mainStream.Write(DbQueries.SetIdentityOn(ti.BigName));
@@ -410,7 +409,7 @@ namespace SQLDumper.Engine
                         this.mainStream.Write(constraintRollBackScript);
                     }
 
-                    if (ti.IsIdentity && sqlQueryInfo.InsertIdentityOnStatement)
+                    if ((ti.Type.Equals(TableType.Table) && ti.IsIdentity && sqlQueryInfo.InsertIdentityOnStatement) || (ti.Type.Equals(TableType.View) && this.CurrentTemplate.ScriptOptDef.SetIdentityOnOff))
                     {
                         this.mainStream.Write(DbQueries.SetIdentityOff(ti.BigName));
                     }
@@ -544,13 +543,13 @@ namespace SQLDumper.Engine
                                 {
                                     // Doubling single quotes keeps a string such as O'Brien as one
                                     // literal, 'O''Brien'.
-                                    columnValue = "'" + dr[index].ToString().Replace("'", "''") + "'";
+                                    columnValue = "N'" + dr[index].ToString().Replace("'", "''") + "'";
                                 }
                                 else if (dr[index].GetType().ToString() == "System.DateTimeOffset")
                                 {
                                     columnValue = "'" + BririvoUtilities.Format.DateTimeOffset((DateTimeOffset)dr[index], this.CurrentTemplate.ScriptOptDef.IgnoreTimeInDateTime) + "'";
                                 }
-                                else if (dr[index].GetType().ToString() == "System.Date")
+                                else if (dr.GetDataTypeName(index) == "date")
                                 {
                                     columnValue = "'" + BririvoUtilities.Format.Date((System.DateTime)dr[index], true) + "'";
                                 }
@@ -981,6 +980,12 @@ namespace SQLDumper.Engine
 
             for (colIndex = 0; colIndex < this.CurrentTemplate.DataDef.SqlQueries.Count; colIndex++)
             {
+                // A query that the dump step skips, with no table name or statement, is not counted.
+                if (string.IsNullOrEmpty(this.CurrentTemplate.DataDef.SqlQueries[colIndex].TableName) || string.IsNullOrEmpty(this.CurrentTemplate.DataDef.SqlQueries[colIndex].TSqlStatement))
+                {
+                    continue;
+                }
+
                 // Custom queries are counted by wrapping them as a derived table, so a statement
                 // that cannot be used as a subquery fails here and stops the dump.
                 canCountQuery = "SELECT COUNT(0) FROM (" + this.CurrentTemplate.DataDef.SqlQueries[colIndex].TSqlStatement + ") customQuery ";

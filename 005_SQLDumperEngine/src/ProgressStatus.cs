@@ -45,14 +45,13 @@ namespace SQLDumper.Engine
 			this.CurrentItemValue+=increment;
 			this.CurrentGlobalValue+= increment;
 			
+			// Elapsed time is measured from ProgressStartDate, which must be set before the first
+			// increment.
+			ElapsedTime = System.DateTime.Now - this.ProgressStartDate ;
 
 			if (CalculatePercentages())
 				if (handler != null)
 					handler(this, null);
-
-			// Elapsed time is measured from ProgressStartDate, which must be set before the first
-			// increment.
-			ElapsedTime = System.DateTime.Now - this.ProgressStartDate ;
 		}
 
 		internal void SetItemCompletion(ProgressStatusEventHandler handler)
@@ -60,7 +59,7 @@ namespace SQLDumper.Engine
 
 			// Adds whatever remains to reach the item maximum, so the global value also advances
 			// by the part the item never reported.
-			double increments = System.Math.Abs(this.MaxCurrentItemValueExpected - this.CurrentItemValue);
+			double increments = System.Math.Max(0, this.MaxCurrentItemValueExpected - this.CurrentItemValue);
 			this.IncrementValue(increments, handler);
 		}
 
@@ -96,13 +95,13 @@ namespace SQLDumper.Engine
 			// A maximum of zero or less counts as done, which also avoids dividing by zero.
 			if (this.MaxGlobalValueExpected > 0)
 			     this.CurrentGlobalPercentage = System.Convert.ToInt16( 
-                    ((this.CurrentGlobalValue / this.MaxGlobalValueExpected) * 100) );
+                    System.Math.Min((this.CurrentGlobalValue / this.MaxGlobalValueExpected) * 100, 100) );
 			else
                 this.CurrentGlobalPercentage = 100;
 			
 			if (this.MaxCurrentItemValueExpected > 0)
 			     this.CurrentItemPercentage = System.Convert.ToInt16(
-                    ((this.CurrentItemValue / this.MaxCurrentItemValueExpected) * 100)); 
+                    System.Math.Min((this.CurrentItemValue / this.MaxCurrentItemValueExpected) * 100, 100)); 
 			else
                 this.CurrentItemPercentage = 100;
 
@@ -111,15 +110,15 @@ namespace SQLDumper.Engine
 				this.CurrentGlobalPercentage = 100;
 
 			// Rounding can reach 100 before the real end (for example 999.6 of 1000 rounds to
-			// 100), so it is held at 99 until the value equals the maximum exactly.
-			if (this.CurrentGlobalPercentage == 100 && CurrentGlobalValue != MaxGlobalValueExpected)
+			// 100), so it is held at 99 until the value reaches the maximum.
+			if (this.CurrentGlobalPercentage == 100 && CurrentGlobalValue < MaxGlobalValueExpected)
 				this.CurrentGlobalPercentage = 99;
 
 			if (this.CurrentItemPercentage > 100)
 				this.CurrentItemPercentage = 100;
 
-			// Same rule for the item: only an exact match with the item maximum shows 100.
-			if (this.CurrentItemPercentage == 100 && CurrentItemValue != MaxCurrentItemValueExpected)
+			// Same rule for the item: only a value at or past the item maximum shows 100.
+			if (this.CurrentItemPercentage == 100 && CurrentItemValue < MaxCurrentItemValueExpected)
 				this.CurrentItemPercentage = 99;
 
 			if (this.CurrentGlobalPercentage != lastG 

@@ -230,6 +230,7 @@ namespace SQLDumper.Tests
         {
             string script = Dump(NewTemplate(t => t.ScriptOptDef.SetIdentityOnOff = true, "dbo.CustomerOrders"));
             Assert.Contains(NL + "-- `dbo.CustomerOrders`" + NL + "SET IDENTITY_INSERT dbo.CustomerOrders ON" + NL + "GO" + NL + "INSERT", script);
+            Assert.EndsWith("SET IDENTITY_INSERT dbo.CustomerOrders OFF" + NL + "GO" + NL, script);
             File.Delete(Path.Combine(dir, "Sample.sql"));
             Assert.DoesNotContain("SET IDENTITY_INSERT", Dump(NewTemplate(null, "dbo.CustomerOrders")));
         }
@@ -239,10 +240,12 @@ namespace SQLDumper.Tests
         {
             Template t = NewTemplate(null);
             t.DataDef.SqlQueries.Add(new TSqlQuery("dbo.Archive", "SELECT Name, Balance, Created FROM dbo.Customers WHERE Active = 1", false));
+            // A query with no statement is skipped, by the count as by the dump.
+            t.DataDef.SqlQueries.Add(new TSqlQuery("dbo.Skipped", string.Empty, false));
             Assert.Equal(new[]
             {
-                "INSERT dbo.Archive (Name, Balance, Created) VALUES ('Alfreds Futterkiste', 1250.50, '20200115 09:30:00')",
-                "INSERT dbo.Archive (Name, Balance, Created) VALUES ('Zoë Café', NULL, '20221231 23:59:59')",
+                "INSERT dbo.Archive (Name, Balance, Created) VALUES (N'Alfreds Futterkiste', 1250.50, '20200115 09:30:00')",
+                "INSERT dbo.Archive (Name, Balance, Created) VALUES (N'Zoë Café', NULL, '20221231 23:59:59')",
             }, Inserts(Dump(t)));
 
             t = NewTemplate(null, "dbo.Customers");
@@ -282,6 +285,12 @@ namespace SQLDumper.Tests
             string script = Dump(NewTemplate(null, "dbo.Customers", "dbo.Orders"), g => g.OnProgressStatusChange += (s, e) => g.Stop());
             Assert.Single(Inserts(script));
             Assert.DoesNotContain("dbo.Orders", script);
+
+            // More rows than counted (added after the count) cap at a hundred.
+            var progress = new ProgressStatus { MaxGlobalValueExpected = 2, MaxCurrentItemValueExpected = 1 };
+            progress.IncrementValue(400, null);
+            Assert.Equal(100, progress.CurrentItemPercentage);
+            Assert.Equal(100, progress.CurrentGlobalPercentage);
         }
 
         [Fact]
