@@ -146,6 +146,7 @@ namespace SQLDumper.UI.Controls
             }
             catch (Exception ex)
             {
+                Req_oHttpWebResponse.Close();
                 ShowErrorMessage(ex.Message);
                 lbl_check_update.Text = Language.CheckUpdate_GettingInformation;
                 this.btnClosePanel.Enabled = true;

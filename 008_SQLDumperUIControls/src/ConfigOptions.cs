@@ -20,10 +20,10 @@ namespace SQLDumper.UI.Controls
         {
             get 
             {
-                // Empty text reads as 0; other text must parse as an Int32, so non-numeric input
-                // throws FormatException and values past Int32 range throw OverflowException.
+                // Empty text reads as 0; other text must parse as an Int64, so non-numeric input
+                // throws FormatException.
                 return !string.IsNullOrEmpty(txtBufferFlushFrequency.Text) ?
-                    Convert.ToInt32(txtBufferFlushFrequency.Text) : 0;
+                    Convert.ToInt64(txtBufferFlushFrequency.Text) : 0;
             }
             set { txtBufferFlushFrequency.Text = value.ToString(); }
         }

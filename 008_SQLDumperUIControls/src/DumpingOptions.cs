@@ -118,6 +118,8 @@ namespace SQLDumper.UI.Controls
             {
                 this.txtOutputDir.Text = dlg.SelectedPath;
             }
+
+            dlg.Dispose();
         }
 
         private void CmbEncoding_SelectedIndexChanged(object sender, EventArgs e)

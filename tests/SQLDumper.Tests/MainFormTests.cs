@@ -316,8 +316,10 @@ namespace SQLDumper.Tests
             DumpingScriptingOptions scripting = Ui.Find<DumpingScriptingOptions>(preferences, "dumpingScriptingOptions1");
             scripting.OneFileByTable = true;
             scripting.MaxFileSize = 5;
+            Ui.Find<ConfigOptions>(preferences, "configOp").FlushBufferFrequency = 3000000000;
             Ui.Click(preferences, "btnSave");
             Assert.False(Overlay(form).Visible);
+            Assert.Equal(3000000000, Settings.Default.FlushBufferFrequency);
 
             MainForm again = Open();
             DumpingScriptingOptions shown = Ui.Find<DumpingScriptingOptions>(again, "dumpingScriptingOptions1");
