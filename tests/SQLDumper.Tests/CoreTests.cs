@@ -45,6 +45,12 @@ namespace SQLDumper.Tests
             string first = File.ReadAllText(Path.Combine(dir, "dump.sql"));
             Assert.Equal("H\n" + string.Concat(Enumerable.Repeat(statement, 3)), first);
             Assert.Equal(statement + statement, File.ReadAllText(Path.Combine(dir, "dump.01.sql")));
+
+            // Closed twice, then written again: the last part goes on.
+            stream.Close();
+            stream.Write(statement);
+            stream.Close();
+            Assert.Equal(statement + statement + statement, File.ReadAllText(Path.Combine(dir, "dump.01.sql")));
             Directory.Delete(dir, true);
         }
 

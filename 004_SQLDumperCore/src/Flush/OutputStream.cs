@@ -84,6 +84,7 @@ namespace SQLDumper.Core.Flush
 			if (writer != null) {
 				writer.Flush();
 				writer.Close();
+				writer = null;
 			}
 			Header = string.Empty;
 		}
@@ -114,7 +115,7 @@ namespace SQLDumper.Core.Flush
 			
 			CurrentFileName += ".sql";
 
-			if (CurrentFileName != LastFileName) {
+			if (CurrentFileName != LastFileName || writer == null) {
 				Close();
 				// Opened in append mode, so an existing file with this name is extended.
 				writer = new StreamWriter(CurrentFileName, true, EncodingType);
