@@ -35,7 +35,14 @@ namespace SQLDumper.Templates
                 dr = null;
             }
             catch (Exception)
-            { }
+            {
+                if (dr != null)
+                {
+                    dr.Close();
+                }
+
+                throw;
+            }
         }
 
         public static void LoadViews(Template currentTemplate)
@@ -57,7 +64,14 @@ namespace SQLDumper.Templates
                 dr = null;
             }
             catch (Exception)
-            { }
+            {
+                if (dr != null)
+                {
+                    dr.Close();
+                }
+
+                throw;
+            }
         }
 
         static List<Table> ProcessInfo(SqlDataReader dr, SQLDumper.Templates.Template  tpl)
