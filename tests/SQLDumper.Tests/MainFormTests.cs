@@ -174,6 +174,7 @@ namespace SQLDumper.Tests
             output.PredefinedEncoding = Bririvo.Core.Types.EncodingTypes.Other;
             output.Encoding = "no-such-encoding";
             Ui.Click(form, "btnExecute");
+            Assert.StartsWith(Language.Main_UnexpectedError, Ui.Find<Label>(form, "lbInfo").Text);
             Assert.True(Ui.Find<Button>(form, "btnExecute").Enabled);
             Assert.True(Ui.Find<Control>(form, "sqlConnector1").Enabled);
             Assert.True(form.MainMenuStrip.Items[0].Enabled);

@@ -470,6 +470,8 @@ namespace SQLDumper
                 DisplayInfo(Language.Main_UnexpectedError + Environment.NewLine + ex.Message, DisplayTypes.Error);
                 if (currentTemplate.ConfigDef.EnableProgressStatus)
                     processStatus1.Stop();
+                // As in onWarning, the message stays visible past the DisplayInfo call below.
+                showCopyright = false;
                 EnableControls(true);
             }
             DisplayInfo(string.Empty, DisplayTypes.None);
