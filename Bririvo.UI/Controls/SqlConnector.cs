@@ -37,13 +37,13 @@ namespace Bririvo.UI.Controls
                 // The indexes follow the item order in InitializeLabels. The getter returns fixed
                 // English names whatever the localized item text is, and returns empty when
                 // nothing is selected.
-                if (this.authMethod.SelectedIndex == 0)
+                if (this.authMethod.SelectedIndex == (int)Types.AuthenticationMethod.SQLServer)
                 {
-                    returnValue = "SQL Server Authentication";
+                    returnValue = Types.AuthenticationMethodDescription.SQLServer;
                 }
-                else if (this.authMethod.SelectedIndex == 1)
+                else if (this.authMethod.SelectedIndex == (int)Types.AuthenticationMethod.Windows)
                 {
-                    returnValue = "Windows Authentication";
+                    returnValue = Types.AuthenticationMethodDescription.Windows;
                 }
 
                 return returnValue;
@@ -233,9 +233,8 @@ namespace Bririvo.UI.Controls
         /// <param name="sender">ComboBox auth method</param>
         private void AuthMethod_SelectedIndexChanged(object sender, EventArgs e)
         {
-            if (this.authMethod.SelectedIndex == 1)
+            if (this.authMethod.SelectedIndex == (int)Types.AuthenticationMethod.Windows)
             {
-                // Windows Authentication
                 this.login.Enabled = false;
                 this.login.Text = string.Empty;
                 this.password.Enabled = false;

@@ -131,8 +131,7 @@ namespace Bririvo.Utilities
         /// <returns></returns>
         public static string Time(System.TimeSpan ts)
         {
-            string date = " " + Format.TimeOfDay(ts);
-            return date;
+            return " " + Format.TimeOfDay(ts);
         }
 
         /// <summary>
@@ -143,9 +142,7 @@ namespace Bririvo.Utilities
         /// <returns></returns>
         public static string Date(System.DateTime date, bool ignoreTime)
         {
-            string strDate = string.Empty;
-
-            strDate = date.Year.ToString() +
+            string strDate = date.Year.ToString() +
                 StringHelper.PadLeft(date.Month.ToString(), 2, "0") +
                 StringHelper.PadLeft(date.Day.ToString(), 2, "0");
 
@@ -159,16 +156,13 @@ namespace Bririvo.Utilities
 
         public static string DateTimeOffset(System.DateTimeOffset date, bool ignoreTime)
         {
-            string strDate = string.Empty;
-
-            strDate = date.Year.ToString() +
+            string strDate = date.Year.ToString() +
                 StringHelper.PadLeft(date.Month.ToString(), 2, "0") +
                 StringHelper.PadLeft(date.Day.ToString(), 2, "0");
 
             if (!ignoreTime)
             {
-                string sign = string.Empty;
-                sign = date.Offset.TotalHours >= 0 ? "+" : "-";
+                string sign = date.Offset.TotalHours >= 0 ? "+" : "-";
 
                 strDate += " " + 
                        date.TimeOfDay.ToString() + " " +

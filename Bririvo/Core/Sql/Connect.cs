@@ -11,17 +11,17 @@ namespace Bririvo.Core.Sql
     {
         public static string BuildConnectionString(Types.AuthenticationMethod authMethod, string serverName, string logOn, string password, string databaseName)
         {
-            SqlConnectionStringBuilder connectionString = new SqlConnectionStringBuilder();
-            connectionString.DataSource = serverName;
-            connectionString.PersistSecurityInfo = false;
+            SqlConnectionStringBuilder builder = new SqlConnectionStringBuilder();
+            builder.DataSource = serverName;
+            builder.PersistSecurityInfo = false;
             switch (authMethod)
             {
                 case Types.AuthenticationMethod.SQLServer:
-                    connectionString.UserID = logOn;
-                    connectionString.Password = password;
+                    builder.UserID = logOn;
+                    builder.Password = password;
                     break;
                 case Types.AuthenticationMethod.Windows:
-                    connectionString.IntegratedSecurity = true;
+                    builder.IntegratedSecurity = true;
                     break;
                 default:
                     throw new InvalidOperationException("A FAZER");
@@ -29,10 +29,10 @@ namespace Bririvo.Core.Sql
 
             if (!string.IsNullOrEmpty(databaseName))
             {
-                connectionString.InitialCatalog = databaseName;
+                builder.InitialCatalog = databaseName;
             }
 
-            return connectionString.ConnectionString;
+            return builder.ConnectionString;
         }
 
         public static SqlConnection ToServer(Types.AuthenticationMethod authMethod, string serverName, string logOn, string password)
