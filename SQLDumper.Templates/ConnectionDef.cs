@@ -23,8 +23,8 @@ namespace SQLDumper.Templates
                 authMethodDescription = value;
                 switch (authMethodDescription)
                 {
-                    case "SQL Server Authentication": AuthMethod = Bririvo.Core.Types.AuthenticationMethod.SQLServer; break;
-                    case "Windows Authentication": AuthMethod = Bririvo.Core.Types.AuthenticationMethod.Windows; break;
+                    case Bririvo.Core.Types.AuthenticationMethodDescription.SQLServer: AuthMethod = Bririvo.Core.Types.AuthenticationMethod.SQLServer; break;
+                    case Bririvo.Core.Types.AuthenticationMethodDescription.Windows: AuthMethod = Bririvo.Core.Types.AuthenticationMethod.Windows; break;
                     default: throw new ApplicationException(Language.Errors_InvalidAuthMethod);
                 }
             }

@@ -20,13 +20,10 @@ namespace SQLDumper.Templates
 
         public static void LoadTables(Template currentTemplate)
         {
-            List<Table> tablesInfo = new List<Table>();
             SqlDataReader dr = null;
 
             try
             {
-                List<Table> tblList = new List<Table>();
-
                 dr = Operations.GetDataReader(currentTemplate.ConnDef.SqlInfo.CurrentConnection, DbQueries.GetAllTables(currentTemplate.ConnDef.SqlInfo.ServerVersion));
 
                 currentTemplate.DataDef.Tables = ProcessInfo(dr, currentTemplate);
@@ -48,7 +45,6 @@ namespace SQLDumper.Templates
         public static void LoadViews(Template currentTemplate)
         {
             SqlDataReader dr = null;
-            List<Table> tablesInfo = new List<Table>();
 
             try
             {
@@ -78,33 +74,33 @@ namespace SQLDumper.Templates
         {
             List<Table> tablesInfo = new List<Table>();
             Table ti = null;
-            string tableName = string.Empty;
-            string columnComparer = null;
-            string columnCurrentValue = string.Empty;
-            string columnCurrent = null;
+            string lastTableName = string.Empty;
+            string currentTableName = null;
+            string lastColumnName = string.Empty;
+            string currentColumnName = null;
 
             while (dr.Read())
             {
                 try
                 {
-                    columnComparer = (string)dr["name"];
-                    columnCurrent = (string)dr["name_column"];
+                    currentTableName = (string)dr["name"];
+                    currentColumnName = (string)dr["name_column"];
 
-                    if (columnComparer != tableName)
+                    if (currentTableName != lastTableName)
                     {
-                        ti = new Table((long)Convert.ToInt32(dr["id"]), dr["owner"].ToString(), dr["name"].ToString(), tpl.ScriptOptDef.AlwaysInsertBrackets);
+                        ti = new Table(Convert.ToInt32(dr["id"]), dr["owner"].ToString(), dr["name"].ToString(), tpl.ScriptOptDef.AlwaysInsertBrackets);
 
-                        ti.AddColumn(columnCurrent, Convert.ToInt32(dr["colorder"]), dr["name_type"].ToString(), dr["CONSTRAINT_TYPE"].ToString(), Format.ToBoolean(dr["IsIdentity"]), Format.ToString(dr["collation"]));
+                        ti.AddColumn(currentColumnName, Convert.ToInt32(dr["colorder"]), dr["name_type"].ToString(), dr["CONSTRAINT_TYPE"].ToString(), Format.ToBoolean(dr["IsIdentity"]), Format.ToString(dr["collation"]));
 
                         tablesInfo.Add(ti);
                     }
                     //Agregando informacion de columnas para las tablas
-                    else if (columnCurrent != columnCurrentValue)
+                    else if (currentColumnName != lastColumnName)
                     {
-                        ti.AddColumn(columnCurrent, Convert.ToInt32(dr["colorder"]), dr["name_type"].ToString(), dr["CONSTRAINT_TYPE"].ToString(), Format.ToBoolean(dr["IsIdentity"]), Format.ToString(dr["collation"]));
+                        ti.AddColumn(currentColumnName, Convert.ToInt32(dr["colorder"]), dr["name_type"].ToString(), dr["CONSTRAINT_TYPE"].ToString(), Format.ToBoolean(dr["IsIdentity"]), Format.ToString(dr["collation"]));
                     }
-                    columnCurrentValue = columnCurrent;
-                    tableName = columnComparer;
+                    lastColumnName = currentColumnName;
+                    lastTableName = currentTableName;
                 }
                 catch (Exception) //this should NOT happen, because column names are distincts
                 { }

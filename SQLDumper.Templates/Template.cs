@@ -39,7 +39,6 @@ namespace SQLDumper.Templates
             try
             {
                 // Create a new XML document.
-                XmlHelper HelperXML = new XmlHelper();
                 XmlDocument xmlDoc = new XmlDocument();
 
                 //Load XML for memory
@@ -132,7 +131,7 @@ namespace SQLDumper.Templates
             rootXML.Attributes.Append(XmlHelper.CreateAttribute(document, "one_file_per_table", Convert.ToInt32(ScriptOptDef.OneFileByTable)));
             rootXML.Attributes.Append(XmlHelper.CreateAttribute(document, "insert_column", Convert.ToInt32(ScriptOptDef.AlwaysInsertColumnName)));
             rootXML.Attributes.Append(XmlHelper.CreateAttribute(document, "generate_script", Convert.ToInt32(ScriptOptDef.CreateSchema)));
-            rootXML.Attributes.Append(XmlHelper.CreateAttribute(document, "max_filesize", Convert.ToInt32(ScriptOptDef.MaxFileSize)));
+            rootXML.Attributes.Append(XmlHelper.CreateAttribute(document, "max_filesize", ScriptOptDef.MaxFileSize));
             rootXML.Attributes.Append(XmlHelper.CreateAttribute(document, "filesize_type", Convert.ToInt32(ScriptOptDef.FileSizeType)));
             rootXML.Attributes.Append(XmlHelper.CreateAttribute(document, "sort_tables", Convert.ToInt32(ScriptOptDef.SortTable)));
             rootXML.Attributes.Append(XmlHelper.CreateAttribute(document, "HeaderIncludesExecutionDate", Convert.ToInt16(ScriptOptDef.HeaderIncludesExecutionDate)));
@@ -200,7 +199,7 @@ namespace SQLDumper.Templates
 
         private void LoadTemplateConfiguration(XmlElement xmlElem)
         {
-            XmlElement element = (XmlElement)xmlElem["config"];
+            XmlElement element = xmlElem["config"];
             if (element != null)
             {
                 ConfigDef.EnableAcceleratorVersion = Format.ToXmlBoolean(XmlHelper.LoadAttrValue(element, "EnableAcceleratorVersion"));
@@ -211,17 +210,17 @@ namespace SQLDumper.Templates
 
         private void LoadTemplateConnection(XmlElement xmlElem)
         {
-            XmlElement element = (XmlElement)xmlElem["connection"];
+            XmlElement element = xmlElem["connection"];
             if (element.HasChildNodes)
             {
                 ConnDef.AuthMethodDescription = XmlHelper.LoadItemData(element, "auth_method");
 
                 switch (ConnDef.AuthMethodDescription)
                 {
-                    case "SQL Server Authentication":
+                    case AuthenticationMethodDescription.SQLServer:
                         ConnDef.AuthMethod = AuthenticationMethod.SQLServer;
                         break;
-                    case "Windows Authentication":
+                    case AuthenticationMethodDescription.Windows:
                         ConnDef.AuthMethod = AuthenticationMethod.Windows;
                         break;
                     default: throw new Exception("Invalid Authentication Method");
@@ -243,31 +242,26 @@ namespace SQLDumper.Templates
 
         private void LoadTemplateData(XmlElement xmlElem)
         {
-            XmlNode xmlNode = null;
-            XmlAttribute attrSchema = null;
-            XmlAttribute attrView = null;
             String fullTableName;
             Table ti = null;
 
             Loading.FillTablesViewsTab(this);
 
             //Load main element for data
-            XmlElement dataElement = (XmlElement)xmlElem["data"];
+            XmlElement dataElement = xmlElem["data"];
             if (dataElement.HasChildNodes)
             {
                 if (dataElement["tables"].HasChildNodes)
                 {
                     foreach (XmlNode table in dataElement["tables"].ChildNodes)
                     {
-                        xmlNode = table;
-                        attrSchema = xmlNode.Attributes["name"];
-                        fullTableName = Filter.SetBrackets(attrSchema.Value, ScriptOptDef.AlwaysInsertBrackets);
+                        fullTableName = Filter.SetBrackets(table.Attributes["name"].Value, ScriptOptDef.AlwaysInsertBrackets);
                         ti = Find.Table(DataDef.Tables, fullTableName);
                         if (ti.ID > 0)
                         {
-                            ti.Top = Format.ToInt(XmlHelper.LoadAttrValue(xmlNode, "top"));
+                            ti.Top = Format.ToInt(XmlHelper.LoadAttrValue(table, "top"));
                             ti.Checked = true;
-                            GetColumnInfo(ti, xmlNode);
+                            GetColumnInfo(ti, table);
                         }
                     }
                 }
@@ -276,15 +270,13 @@ namespace SQLDumper.Templates
                 {
                     foreach (XmlNode view in dataElement["views"].ChildNodes)
                     {
-                        xmlNode = view;
-                        attrView = xmlNode.Attributes["name"];
-                        fullTableName = Filter.SetBrackets(attrView.Value, ScriptOptDef.AlwaysInsertBrackets);
+                        fullTableName = Filter.SetBrackets(view.Attributes["name"].Value, ScriptOptDef.AlwaysInsertBrackets);
                         ti = Find.Table(DataDef.Views, fullTableName);
                         if (ti.ID > 0)
                         {
-                            ti.Top = Format.ToInt(XmlHelper.LoadAttrValue(xmlNode, "top"));
+                            ti.Top = Format.ToInt(XmlHelper.LoadAttrValue(view, "top"));
                             ti.Checked = true;
-                            GetColumnInfo(ti, xmlNode);
+                            GetColumnInfo(ti, view);
                         }
                     }
                 }
@@ -308,8 +300,7 @@ namespace SQLDumper.Templates
                     {
                         foreach (XmlNode query in dataElement["sqlQuerys"].ChildNodes)
                         {
-                            xmlNode = query;
-                            DataDef.SqlQueries.Add(new TSqlQuery(XmlHelper.LoadItemData(xmlNode, "name"), XmlHelper.LoadItemData(xmlNode, "query"), ScriptOptDef.AlwaysInsertBrackets));
+                            DataDef.SqlQueries.Add(new TSqlQuery(XmlHelper.LoadItemData(query, "name"), XmlHelper.LoadItemData(query, "query"), ScriptOptDef.AlwaysInsertBrackets));
                         }
                     }
                 }
@@ -318,7 +309,7 @@ namespace SQLDumper.Templates
 
         private void LoadTemplateScriptingOptions(XmlElement xmlElem)
         {
-            XmlElement element = (XmlElement)xmlElem["options"];
+            XmlElement element = xmlElem["options"];
 
             ScriptOptDef.OneFileByTable = Format.ToXmlBoolean(XmlHelper.LoadAttrValue(element, "one_file_per_table"));
             ScriptOptDef.AlwaysInsertColumnName = Format.ToXmlBoolean(XmlHelper.LoadAttrValue(element, "insert_column"));
@@ -365,12 +356,12 @@ namespace SQLDumper.Templates
 
         private void LoadTemplateOutput(XmlElement xmlElem)
         {
-            XmlElement element = (XmlElement)xmlElem["output"];
+            XmlElement element = xmlElem["output"];
             OutputDef.CustomOutputFileName = Format.ToXmlBoolean(XmlHelper.LoadAttrValue(element, "setOutputFile"));
             OutputDef.OutputFileName = XmlHelper.LoadItemData(element, "file");
             OutputDef.OutputDirPath = XmlHelper.LoadItemData(element, "folder");
 
-            element = (XmlElement)element["encoding"];
+            element = element["encoding"];
 
             OutputDef.Encoding = XmlHelper.LoadAttrValue(element, "custom");
             OutputDef.PredefinedEncoding = (EncodingTypes)Format.ToInt(XmlHelper.LoadAttrValue(element, "predefined"));
@@ -379,11 +370,9 @@ namespace SQLDumper.Templates
         private void GetColumnInfo(Table ti, XmlNode xmlNode)
         {
             Column ci = null;
-            XmlElement columns = null;
             foreach (Column colInfo in ti.Columns)
             {
-                ci = colInfo;
-                ci.Checked = false;
+                colInfo.Checked = false;
             }
             if (xmlNode["columns"] != null)
             {
@@ -391,13 +380,12 @@ namespace SQLDumper.Templates
                 {
                     foreach (XmlElement column in xmlNode["columns"].ChildNodes)
                     {
-                        columns = column;
-                        ci = ti.FindColumn(columns.InnerText);
+                        ci = ti.FindColumn(column.InnerText);
                         ci.Checked = true;
 
-                        ci.WhereClause = XmlHelper.LoadAttrValue(columns, "where");
-                        ci.OrderByIndex = Format.ToInt(XmlHelper.LoadAttrValue(columns, "orderByIndex"));
-                        ci.OrderByDirection = Core.Helpers.Translator.StringToOrderByDirection(XmlHelper.LoadAttrValue(columns, "orderByDirection"));
+                        ci.WhereClause = XmlHelper.LoadAttrValue(column, "where");
+                        ci.OrderByIndex = Format.ToInt(XmlHelper.LoadAttrValue(column, "orderByIndex"));
+                        ci.OrderByDirection = Core.Helpers.Translator.StringToOrderByDirection(XmlHelper.LoadAttrValue(column, "orderByDirection"));
                     }
                 }
             }
@@ -434,22 +422,22 @@ namespace SQLDumper.Templates
                                 ci = ti.Columns[j];
                                 if (ci.Checked)
                                 {
-                                    XmlElement x = XmlHelper.CreateElement(document, "column", Filter.UnsetBrackets(ci.Name));
+                                    XmlElement columnElement = XmlHelper.CreateElement(document, "column", Filter.UnsetBrackets(ci.Name));
                                     if (!String.IsNullOrEmpty(ci.WhereClause))
                                     {
-                                        x.Attributes.Append(XmlHelper.CreateAttribute(document, "where", ci.WhereClause));
+                                        columnElement.Attributes.Append(XmlHelper.CreateAttribute(document, "where", ci.WhereClause));
                                     }
                                     if (ci.OrderByIndex > 0)
                                     {
-                                        x.Attributes.Append(XmlHelper.CreateAttribute(document, "orderByIndex", ci.OrderByIndex));
+                                        columnElement.Attributes.Append(XmlHelper.CreateAttribute(document, "orderByIndex", ci.OrderByIndex));
                                     }
                                     orderBuffer = Core.Helpers.Translator.OrderByDirectionToString(ci.OrderByDirection);
                                     if (!String.IsNullOrEmpty(orderBuffer))
                                     {
-                                        x.Attributes.Append(XmlHelper.CreateAttribute(document, "orderByDirection", orderBuffer));
+                                        columnElement.Attributes.Append(XmlHelper.CreateAttribute(document, "orderByDirection", orderBuffer));
                                     }
 
-                                    docElem["columns"].AppendChild(x);
+                                    docElem["columns"].AppendChild(columnElement);
                                 }
                             }
                         }

@@ -14,7 +14,7 @@ namespace SQLDumper.Core.Commons
             var str = (name == null ? string.Empty : name.ToString());
             var ret = str;
             if (!string.IsNullOrEmpty(str)) {
-                var pos = default(int);
+                int pos;
                 var ownerName = string.Empty;
                 var tableName = string.Empty;
 
@@ -45,7 +45,7 @@ namespace SQLDumper.Core.Commons
 				// A string that already starts with [ and ends with ] is returned unchanged.
 				if (!str.StartsWith("[") || !str.EndsWith("]")) {
 
-					var pos = default(int);
+					int pos;
 					var ownerName = string.Empty;
 					var tableName = string.Empty;
 

@@ -107,7 +107,7 @@ namespace SQLDumper.Core.Flush
 
 			// The statement is already counted. If it reaches the limit, it goes to the next part,
 			// so a file exceeds the limit only when one statement is larger than it.
-			if ((decimal)CurrentOutputSize >= MaxFileSizeBytes) {
+			if (CurrentOutputSize >= MaxFileSizeBytes) {
 				TotalCurrentItems += 1;
 				CurrentFileName = FileNameInUse + "." + StringHelper.PadLeft(TotalCurrentItems.ToString(), 2, "0");
 			}
