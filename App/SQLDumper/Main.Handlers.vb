@@ -543,7 +543,7 @@ Partial Public Class Main
             Select Case cmbEncoding.SelectedIndex
                 Case Dumper.Types.EncodingTypes.ASCII : Return System.Text.Encoding.ASCII
                 Case Dumper.Types.EncodingTypes.Unicode : Return System.Text.Encoding.Unicode
-                Case Dumper.Types.EncodingTypes.UTFEight : Return System.Text.Encoding.UTF8
+                Case Dumper.Types.EncodingTypes.UTF8 : Return System.Text.Encoding.UTF8
                 Case Dumper.Types.EncodingTypes.Other
                     If txtEncoding.Text.Equals(String.Empty) = False Then
                         Return System.Text.Encoding.GetEncoding(txtEncoding.Text)

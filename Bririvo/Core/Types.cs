@@ -26,7 +26,7 @@ namespace Bririvo.Core
         {
             ANSIDefault,
             Unicode,
-            UTFEight,
+            UTF8,
             ASCII,
             Other
         }

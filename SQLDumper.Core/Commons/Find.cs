@@ -53,24 +53,24 @@ namespace SQLDumper.Core.Commons
         /// <summary>
         /// Gets the current encoding
         /// </summary>
-        /// <param name="cmbEncoding">ComboBox to get the select option</param>
-        /// <param name="txtEncoding">Textbox to get the assigned encoding</param>
-        public static Encoding CurrentEncoding(Bririvo.Core.Types.EncodingTypes cmbEncoding, string txtEncoding)
+        /// <param name="predefinedEncoding">The selected predefined encoding</param>
+        /// <param name="customEncoding">The encoding name used when Other is selected</param>
+        public static Encoding CurrentEncoding(Bririvo.Core.Types.EncodingTypes predefinedEncoding, string customEncoding)
         {
             Encoding encod = Encoding.Default;
-            switch (cmbEncoding) {
+            switch (predefinedEncoding) {
                 case Bririvo.Core.Types.EncodingTypes.ASCII:
                     encod = Encoding.ASCII;
                     break;
                 case Bririvo.Core.Types.EncodingTypes.Unicode:
                     encod = Encoding.Unicode;
                     break;
-                case Bririvo.Core.Types.EncodingTypes.UTFEight:
+                case Bririvo.Core.Types.EncodingTypes.UTF8:
                     encod = Encoding.UTF8;
                     break;
                 case Bririvo.Core.Types.EncodingTypes.Other:
-                    if (!string.IsNullOrEmpty(txtEncoding)) {
-                        encod = Encoding.GetEncoding(txtEncoding);
+                    if (!string.IsNullOrEmpty(customEncoding)) {
+                        encod = Encoding.GetEncoding(customEncoding);
                     }
                     break;
             }

@@ -29,12 +29,12 @@ namespace SQLDumper.Core.Helpers
         /// </summary>
         public static string SortTableSequence(List<Table> currentTables)
         {
-            var i = default(int);
+            int i;
             var xmlItems = new XmlItemList();
             Table t = null;
 
             // Table IDs are sent as an <items> list in list order. The dependency order comes back
-            // from DbQueries.GetOrdererTables as a string.
+            // from DbQueries.GetOrderedTables as a string.
             for (i = 1; i <= currentTables.Count; i++) {
                 t = currentTables[i - 1];
                 xmlItems.AddItem(t.ID.ToString());
@@ -42,7 +42,7 @@ namespace SQLDumper.Core.Helpers
             // Closes the <items> element. It must run before ToString.
             xmlItems.NoMoreItems();
 
-            return DbQueries.GetOrdererTables(xmlItems.ToString());
+            return DbQueries.GetOrderedTables(xmlItems.ToString());
 
         }
 	}

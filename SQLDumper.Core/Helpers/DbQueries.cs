@@ -53,7 +53,7 @@ namespace SQLDumper.Core.Helpers
 		/// tables that others reference before the tables that reference them. The ids are read
 		/// with OPENXML; a table's level is the length of its longest chain of references.
 		/// </summary>
-		public static string GetOrdererTables(string xmlIds)
+		public static string GetOrderedTables(string xmlIds)
 		{
 			// Single quotes are doubled so the XML stays one string literal inside the batch.
 			return "SET NOCOUNT ON" + Environment.NewLine +

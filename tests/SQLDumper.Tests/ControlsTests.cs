@@ -238,7 +238,7 @@ namespace SQLDumper.Tests
             encodings.SelectedIndex = 2;
             Assert.False(custom.Visible);
             Assert.Equal(string.Empty, options.Encoding);
-            Assert.Equal(Bririvo.Core.Types.EncodingTypes.UTFEight, options.PredefinedEncoding);
+            Assert.Equal(Bririvo.Core.Types.EncodingTypes.UTF8, options.PredefinedEncoding);
             options.PredefinedEncoding = Bririvo.Core.Types.EncodingTypes.ASCII;
             Assert.Equal("ASCII", encodings.Text);
             form.Close();

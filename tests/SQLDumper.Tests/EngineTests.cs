@@ -175,7 +175,7 @@ namespace SQLDumper.Tests
         }
 
         [Theory]
-        [InlineData(EncodingTypes.UTFEight, "", "utf-8", "N'Zoë Café'")]
+        [InlineData(EncodingTypes.UTF8, "", "utf-8", "N'Zoë Café'")]
         [InlineData(EncodingTypes.Unicode, "", "utf-16", "N'Zoë Café'")]
         [InlineData(EncodingTypes.ASCII, "", "us-ascii", "N'Zo? Caf?'")]
         [InlineData(EncodingTypes.Other, "iso-8859-1", "iso-8859-1", "N'Zoë Café'")]

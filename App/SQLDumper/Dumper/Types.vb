@@ -31,7 +31,7 @@ Public Class Types
     Public Enum EncodingTypes As Integer
         ANSIDefault = 0
         Unicode = 1
-        UTFEight = 2
+        UTF8 = 2
         ASCII = 3
         Other = 4
     End Enum

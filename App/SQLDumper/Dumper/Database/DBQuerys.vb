@@ -33,7 +33,7 @@ Namespace SQLDumper.Dumper.Database
 
         ''' <summary>
         ''' Gives one row per view column, and a column in several constraints repeats. order_id is
-        ''' a constant 0, matching the leading column of the GetOrdererTables result.
+        ''' a constant 0, matching the leading column of the GetOrderedTables result.
         ''' </summary>
         Public Shared Function GetViews(ByVal ServerVersion As Integer) As String
             Dim ret As String
@@ -114,7 +114,7 @@ Namespace SQLDumper.Dumper.Database
         ''' the tables that reference them, then lists their columns in rank order. XmlIds must hold
         ''' /items/item elements whose id attribute is a table's object id.
         ''' </summary>
-        Public Shared Function GetOrdererTables(ByVal XmlIds As String) As String
+        Public Shared Function GetOrderedTables(ByVal XmlIds As String) As String
             ' Single quotes in XmlIds are doubled so the XML stays one string literal inside the
             ' batch.
             Dim s As String = _
@@ -395,7 +395,7 @@ Namespace SQLDumper.Dumper.Database
         End Function
 
         ''' <summary>
-        ''' Turns the checked tables into the XML id list for GetOrdererTables and returns the batch
+        ''' Turns the checked tables into the XML id list for GetOrderedTables and returns the batch
         ''' text, not its result. Every item must be a Core.Structure.Table. Any error is shown in a
         ''' message box and "" is returned, so callers must treat an empty string as failure.
         ''' </summary>
@@ -411,7 +411,7 @@ Namespace SQLDumper.Dumper.Database
                 Next
 
                 XmlItemList.NoMoreItems()
-                Dim return_tbls As String = GetOrdererTables(XmlItemList.ToString)
+                Dim return_tbls As String = GetOrderedTables(XmlItemList.ToString)
 
                 Return return_tbls
             Catch ex As Exception
