@@ -265,12 +265,12 @@ namespace SQLDumper.Engine
         private void DumpTable(Template currentTemplate, Table ti)
         {
             SqlDatabase.SqlDataReader dr = null;
-            StringBuilder commentBuffer = new StringBuilder();
-            bool isSqlInjectionSafe = false;
+            StringBuilder statementBuffer = new StringBuilder();
+            bool hasOwnConstraints = false;
             string constraintScript = string.Empty;
             string constraintRollBackScript = string.Empty;
             long rowInsertedCount = 0;
-            bool isSqlInjectionSafeOption = true;
+            bool useAccelerator = true;
             ConstructSqlQueryInfo sqlQueryInfo = new ConstructSqlQueryInfo();
 
             try
@@ -300,8 +300,8 @@ namespace SQLDumper.Engine
                 {
                     // Decides whether the server builds each row itself, in which case only column
                     // 0 is read, or whether the columns are formatted one by one in ProcessLine.
-                    isSqlInjectionSafeOption = Accelerator.CanUseAccelerator(this.CurrentTemplate, ti);
-                    sqlQueryInfo = Inspector.ConstructSqlQuery(this.CurrentTemplate, ti, isSqlInjectionSafeOption);
+                    useAccelerator = Accelerator.CanUseAccelerator(this.CurrentTemplate, ti);
+                    sqlQueryInfo = Inspector.ConstructSqlQuery(this.CurrentTemplate, ti, useAccelerator);
 
                     // Any behaviour other than plain insert needs a primary key to match existing
                     // rows, so a table without one is stopped here and reported through the error
@@ -341,8 +341,8 @@ namespace SQLDumper.Engine
 
                     // The constraint script and its rollback are written only when this returns
                     // true, and they always go together around the rows.
-                    isSqlInjectionSafe = Inspector.GetOwnConstraintsString(this.CurrentTemplate, ti, ref constraintScript, ref constraintRollBackScript);
-                    if (isSqlInjectionSafe)
+                    hasOwnConstraints = Inspector.GetOwnConstraintsString(this.CurrentTemplate, ti, ref constraintScript, ref constraintRollBackScript);
+                    if (hasOwnConstraints)
                     {
                         this.mainStream.Write(constraintScript);
                     }
@@ -354,23 +354,23 @@ namespace SQLDumper.Engine
                             break;
                         }
 
-                        if (!isSqlInjectionSafeOption)
+                        if (!useAccelerator)
                         {
-                            commentBuffer.Append(this.ProcessLine(ti, dr, sqlQueryInfo));
+                            statementBuffer.Append(this.ProcessLine(ti, dr, sqlQueryInfo));
                         }
                         else
                         {
                             // Each row arrives fully built in the first reader column, so the
                             // statement is just the insert prefix plus that value; the per-column
                             // formatting in ProcessLine is skipped on this path.
-                            commentBuffer.Append(sqlQueryInfo.InsertIntoStatement + "VALUES (" + dr[0] + ")" + Environment.NewLine);
+                            statementBuffer.Append(sqlQueryInfo.InsertIntoStatement + "VALUES (" + dr[0] + ")" + Environment.NewLine);
                         }
 
                         // A separator follows every Nth statement: with N = 100, the statements
                         // 100, 200 and so on. The count is still the number before this row.
                         if (this.CurrentTemplate.ScriptOptDef.SetGOEachNStatements > 0 && (rowInsertedCount + 1) % this.CurrentTemplate.ScriptOptDef.SetGOEachNStatements == 0)
                         {
-                            commentBuffer.Append(Constants.RegisterSeparator);
+                            statementBuffer.Append(Constants.RegisterSeparator);
                         }
 
                         // Flushes the buffer to the stream every FlushBufferFrequency rows, once
@@ -379,10 +379,10 @@ namespace SQLDumper.Engine
                         // makes the modulo throw and the table is reported as an error.
                         if (rowInsertedCount % this.CurrentTemplate.ConfigDef.FlushBufferFrequency == 0 && rowInsertedCount >= this.CurrentTemplate.ConfigDef.FlushBufferFrequency)
                         {
-                            this.mainStream.Write(commentBuffer.ToString());
+                            this.mainStream.Write(statementBuffer.ToString());
                             this.CallMessagingEvent(ti.Name + " " + Utility.Embrace(rowInsertedCount.ToString()));
 
-                            commentBuffer = new StringBuilder();
+                            statementBuffer = new StringBuilder();
                         }
 
                         if (this.CurrentTemplate.ConfigDef.EnableProgressStatus)
@@ -400,11 +400,11 @@ namespace SQLDumper.Engine
                     this.CallMessagingEvent(ti.Name + " " + Utility.Embrace(rowInsertedCount.ToString()));
                     // Writes whatever is left in the buffer after the last flush, including the
                     // rows read before a stop request.
-                    this.mainStream.Write(commentBuffer.ToString());
+                    this.mainStream.Write(statementBuffer.ToString());
 
                     // The rollback script is written after the last buffered rows, so every row
                     // statement comes before it.
-                    if (isSqlInjectionSafe)
+                    if (hasOwnConstraints)
                     {
                         this.mainStream.Write(constraintRollBackScript);
                     }
@@ -446,14 +446,13 @@ namespace SQLDumper.Engine
         private void DumpCustomQueries(Template currentTemplate, TSqlQuery sqlQueryObj)
         {
             SqlDatabase.SqlDataReader dr = null;
-            StringBuilder commentBuffer = new StringBuilder();
+            StringBuilder statementBuffer = new StringBuilder();
             StringBuilder rowContent = null;
 
             int index = 0;
             string insertIntoStatement = string.Empty;
             string columnValue = string.Empty;
             long rowInsertedCount = 0;
-            string rowStatement = string.Empty;
             bool firstColumnProcessed = false;
 
             try
@@ -588,23 +587,21 @@ namespace SQLDumper.Engine
                                 }
                             }
 
-                            rowStatement = rowContent.ToString();
-
-                            commentBuffer.Append(insertIntoStatement);
-                            commentBuffer.Append("VALUES (" + rowStatement + ")");
-                            commentBuffer.Append(Environment.NewLine);
+                            statementBuffer.Append(insertIntoStatement);
+                            statementBuffer.Append("VALUES (" + rowContent.ToString() + ")");
+                            statementBuffer.Append(Environment.NewLine);
 
                             if (this.CurrentTemplate.ScriptOptDef.SetGOEachNStatements > 0 && (rowInsertedCount + 1) % this.CurrentTemplate.ScriptOptDef.SetGOEachNStatements == 0)
                             {
-                                commentBuffer.Append(Constants.RegisterSeparator);
+                                statementBuffer.Append(Constants.RegisterSeparator);
                             }
 
                             if (rowInsertedCount % this.CurrentTemplate.ConfigDef.FlushBufferFrequency == 0 && rowInsertedCount >= this.CurrentTemplate.ConfigDef.FlushBufferFrequency)
                             {
-                                this.mainStream.Write(commentBuffer.ToString());
+                                this.mainStream.Write(statementBuffer.ToString());
                                 this.CallMessagingEvent(sqlQueryObj.TableName + " " + Utility.Embrace(rowInsertedCount.ToString()));
 
-                                commentBuffer = new StringBuilder();
+                                statementBuffer = new StringBuilder();
                             }
 
                             if (this.CurrentTemplate.ConfigDef.EnableProgressStatus)
@@ -617,7 +614,7 @@ namespace SQLDumper.Engine
                         }
 
                         this.CallMessagingEvent(sqlQueryObj.TableName + " " + Utility.Embrace(rowInsertedCount.ToString()));
-                        this.mainStream.Write(commentBuffer.ToString());
+                        this.mainStream.Write(statementBuffer.ToString());
 
                         if (this.CurrentTemplate.ScriptOptDef.SetIdentityOnOff)
                         {
@@ -757,10 +754,10 @@ namespace SQLDumper.Engine
             StringBuilder valuesColumnValues = new StringBuilder();
             StringBuilder updateColumnValues = new StringBuilder();
             Column objColumn = null;
-            string mscolumnValue = string.Empty;
+            string columnValue = string.Empty;
             string updateCommand = sqlQueryInfo.UpdateStatement;
             string valuesColumnValuesString = string.Empty;
-            string updateColumnValuesColumnString = string.Empty;
+            string updateColumnValuesString = string.Empty;
             bool hasWhereStatement = !string.IsNullOrEmpty(updateCommand);
             object colValue = null;
 
@@ -780,55 +777,55 @@ namespace SQLDumper.Engine
 
                         if (colValue.GetType().FullName == "System.DBNull")
                         {
-                            mscolumnValue = "NULL";
+                            columnValue = "NULL";
                         }
                         else
                         {
                             switch (objColumn.Type)
                             {
                                 case SQL.Int:
-                                    mscolumnValue = colValue.ToString().Replace(",", ".").Replace(System.Windows.Forms.Application.CurrentCulture.NumberFormat.CurrencyDecimalSeparator, ".");
+                                    columnValue = colValue.ToString().Replace(",", ".").Replace(System.Windows.Forms.Application.CurrentCulture.NumberFormat.CurrencyDecimalSeparator, ".");
                                     break;
 
                                 case SQL.String:
-                                    mscolumnValue = "'" + colValue.ToString().Replace("'", "''") + "'";
+                                    columnValue = "'" + colValue.ToString().Replace("'", "''") + "'";
                                     break;
 
                                 case SQL.StringUnicode:
-                                    mscolumnValue = "N'" + colValue.ToString().Replace("'", "''") + "'";
+                                    columnValue = "N'" + colValue.ToString().Replace("'", "''") + "'";
                                     break;
 
                                 case SQL.DateTime:
-                                    mscolumnValue = "'" + BririvoUtilities.Format.Date((DateTime)colValue, this.CurrentTemplate.ScriptOptDef.IgnoreTimeInDateTime) + "'";
+                                    columnValue = "'" + BririvoUtilities.Format.Date((DateTime)colValue, this.CurrentTemplate.ScriptOptDef.IgnoreTimeInDateTime) + "'";
                                     break;
 
                                 case SQL.Binary:
-                                    mscolumnValue = CoreCommons.Commons.BinaryToHex((byte[])colValue);
+                                    columnValue = CoreCommons.Commons.BinaryToHex((byte[])colValue);
                                     break;
 
                                 case SQL.Boolean:
-                                    mscolumnValue = Convert.ToInt32(Convert.ToBoolean(colValue)).ToString();
+                                    columnValue = Convert.ToInt32(Convert.ToBoolean(colValue)).ToString();
                                     break;
 
                                 case SQL.GUID:
-                                    mscolumnValue = "'" + colValue.ToString() + "'";
+                                    columnValue = "'" + colValue.ToString() + "'";
                                     break;
 
                                 case SQL.Date:
-                                    mscolumnValue = "'" + BririvoUtilities.Format.Date((DateTime)colValue, true) + "'";
+                                    columnValue = "'" + BririvoUtilities.Format.Date((DateTime)colValue, true) + "'";
                                     break;
 
                                 case SQL.DateTimeOffset:
-                                    mscolumnValue = "'" + BririvoUtilities.Format.DateTimeOffset((DateTimeOffset)colValue, this.CurrentTemplate.ScriptOptDef.IgnoreTimeInDateTime) + "'";
+                                    columnValue = "'" + BririvoUtilities.Format.DateTimeOffset((DateTimeOffset)colValue, this.CurrentTemplate.ScriptOptDef.IgnoreTimeInDateTime) + "'";
                                     break;
 
                                 case SQL.Time:
-                                    mscolumnValue = "'" + BririvoUtilities.Format.Time((TimeSpan)colValue) + "'";
+                                    columnValue = "'" + BririvoUtilities.Format.Time((TimeSpan)colValue) + "'";
                                     break;
 
                                 case SQL.HierarchyId:
                                     MSFormats.SqlHierarchyId currentHierarchyId = (MSFormats.SqlHierarchyId)colValue;
-                                    mscolumnValue = "'" + currentHierarchyId.ToString() + "'";
+                                    columnValue = "'" + currentHierarchyId.ToString() + "'";
                                     break;
 
                                 case SQL.Geography:
@@ -836,23 +833,23 @@ namespace SQLDumper.Engine
                                     // Spatial values are rebuilt from their text form together
                                     // with their SRID, so the server recreates the same shape in
                                     // the same reference system.
-                                    mscolumnValue = "geography::STGeomFromText('" + currentGeography + "', " + currentGeography.STSrid + ")";
+                                    columnValue = "geography::STGeomFromText('" + currentGeography + "', " + currentGeography.STSrid + ")";
                                     break;
 
                                 case SQL.Geometry:
                                     MSFormats.SqlGeometry currentGeometry = (MSFormats.SqlGeometry)colValue;
-                                    mscolumnValue = "geometry::STGeomFromText('" + currentGeometry + "', " + currentGeometry.STSrid + ")";
+                                    columnValue = "geometry::STGeomFromText('" + currentGeometry + "', " + currentGeometry.STSrid + ")";
                                     break;
 
                                 default:
                                     // Unlisted types are quoted with single quotes doubled and
                                     // trimmed, so leading and trailing spaces are lost.
-                                    mscolumnValue = "'" + colValue.ToString().Replace("'", "''").Trim() + "'";
+                                    columnValue = "'" + colValue.ToString().Replace("'", "''").Trim() + "'";
                                     break;
                             }
                         }
 
-                        valuesColumnValues.Append(mscolumnValue + ", ");
+                        valuesColumnValues.Append(columnValue + ", ");
                         
                         // Update statements exist only when the query info carries an update
                         // template. Primary key values fill its #name# placeholders, and every
@@ -861,11 +858,11 @@ namespace SQLDumper.Engine
                         {
                             if (objColumn.ConstraintType == ColumnConstraintType.PrimaryKey)
                             {
-                                updateCommand = updateCommand.Replace("#" + objColumn.Name + "#", mscolumnValue);
+                                updateCommand = updateCommand.Replace("#" + objColumn.Name + "#", columnValue);
                             }
                             else
                             {
-                                updateColumnValues.Append(objColumn.Name + " = " + mscolumnValue + ", ");
+                                updateColumnValues.Append(objColumn.Name + " = " + columnValue + ", ");
                             }
                         }
                     }
@@ -884,18 +881,18 @@ namespace SQLDumper.Engine
 
                 if (updateColumnValues.Length >= 2)
                 {
-                    updateColumnValuesColumnString = updateColumnValues.ToString().Substring(0, updateColumnValues.Length - 2);
+                    updateColumnValuesString = updateColumnValues.ToString().Substring(0, updateColumnValues.Length - 2);
                 }
                 else
                 {
-                    updateColumnValuesColumnString = updateColumnValues.ToString();
+                    updateColumnValuesString = updateColumnValues.ToString();
                 }
 
                 currentRow.Append(Inspector.GetSqlScript(
                     this.CurrentTemplate.ScriptOptDef.ExecutingBehaviour,
                     ti.BigName,
                     sqlQueryInfo.InsertIntoStatement + "VALUES (" + valuesColumnValuesString + ")",
-                    updateColumnValuesColumnString,
+                    updateColumnValuesString,
                     updateCommand));
             }
             catch (Exception ex)
@@ -938,7 +935,7 @@ namespace SQLDumper.Engine
 
             Column objColumn = null;
             string whereClause = string.Empty;
-            string canCountQuery = string.Empty;
+            string countQuery = string.Empty;
             int index = 0;
             int colIndex = 0;
 
@@ -946,7 +943,7 @@ namespace SQLDumper.Engine
             {
                 // Counts use the same WHERE filters as the dump, so the progress total matches the
                 // rows that will actually be read. Filters on checked columns are joined with AND.
-                canCountQuery = "SELECT COUNT(0) FROM " + itemsToDump[index].BigName;
+                countQuery = "SELECT COUNT(0) FROM " + itemsToDump[index].BigName;
                 whereClause = string.Empty;
 
                 for (colIndex = 0; colIndex < itemsToDump[index].Columns.Count; colIndex++)
@@ -961,18 +958,18 @@ namespace SQLDumper.Engine
                 if (!string.IsNullOrEmpty(whereClause))
                 {
                     // Removes the last " AND ", which is 5 characters.
-                    canCountQuery = canCountQuery + " WHERE " + whereClause.Substring(0, whereClause.Length - 5);
+                    countQuery = countQuery + " WHERE " + whereClause.Substring(0, whereClause.Length - 5);
                 }
 
                 try
                 {
-                    itemsToDump[index].NumberOfRowsToDump = Convert.ToInt64(Operations.GetScalar(this.CurrentTemplate.ConnDef.SqlInfo.CurrentConnection, canCountQuery));
+                    itemsToDump[index].NumberOfRowsToDump = Convert.ToInt64(Operations.GetScalar(this.CurrentTemplate.ConnDef.SqlInfo.CurrentConnection, countQuery));
                 }
                 catch 
                 { 
                     // A failed count stops the whole dump. It reaches Dump as a general error, not
                     // as a warning.
-                    throw new ApplicationException("Error running Sql Query - [" + canCountQuery + "]"); 
+                    throw new ApplicationException("Error running Sql Query - [" + countQuery + "]"); 
                 }
 
                 this.CurrentProgressStatus.MaxGlobalValueExpected += itemsToDump[index].NumberOfRowsToDump;
@@ -988,14 +985,14 @@ namespace SQLDumper.Engine
 
                 // Custom queries are counted by wrapping them as a derived table, so a statement
                 // that cannot be used as a subquery fails here and stops the dump.
-                canCountQuery = "SELECT COUNT(0) FROM (" + this.CurrentTemplate.DataDef.SqlQueries[colIndex].TSqlStatement + ") customQuery ";
+                countQuery = "SELECT COUNT(0) FROM (" + this.CurrentTemplate.DataDef.SqlQueries[colIndex].TSqlStatement + ") customQuery ";
                 try
                 {
-                    this.CurrentTemplate.DataDef.SqlQueries[colIndex].NumberOfRowsToDump = Convert.ToInt64(Operations.GetScalar(this.CurrentTemplate.ConnDef.SqlInfo.CurrentConnection, canCountQuery));
+                    this.CurrentTemplate.DataDef.SqlQueries[colIndex].NumberOfRowsToDump = Convert.ToInt64(Operations.GetScalar(this.CurrentTemplate.ConnDef.SqlInfo.CurrentConnection, countQuery));
                 }
                 catch 
                 { 
-                    throw new ApplicationException("Error running Sql Custom Query - [" + canCountQuery + "]"); 
+                    throw new ApplicationException("Error running Sql Custom Query - [" + countQuery + "]"); 
                 }
                 
                 this.CurrentProgressStatus.MaxGlobalValueExpected += this.CurrentTemplate.DataDef.SqlQueries[colIndex].NumberOfRowsToDump;
@@ -1008,7 +1005,7 @@ namespace SQLDumper.Engine
         /// <param name="fileName">file name</param>
         private void DeleteOldFiles(string fileName)
         {
-            bool greaterThanMaxFileSize = true;
+            bool partFound = true;
             int index = 0;
 
             try
@@ -1017,7 +1014,7 @@ namespace SQLDumper.Engine
                 // stopping at the first number that is missing. Any part after a gap is left in
                 // place.
                 System.IO.File.Delete(fileName + Constants.FileExtension);
-                while (greaterThanMaxFileSize)
+                while (partFound)
                 {
                     index++;
                     if (System.IO.File.Exists(fileName + "." + BririvoUtilities.StringHelper.PadLeft(index.ToString(), 2, "0") + Constants.FileExtension))
@@ -1026,7 +1023,7 @@ namespace SQLDumper.Engine
                     }
                     else
                     {
-                        greaterThanMaxFileSize = false;
+                        partFound = false;
                     }
                 }
             }
@@ -1039,14 +1036,14 @@ namespace SQLDumper.Engine
         /// <summary>
         /// Writes a exception message to log file in the user's personal documents folder
         /// </summary>
-        /// <param name="ex">The exception</param>
+        /// <param name="exceptionMessage">The exception message</param>
         /// <param name="message">The message</param>
-        private void ErrorMessage(string ex, string message)
+        private void WriteErrorLog(string exceptionMessage, string message)
         {
             // Appends to a log file in the user's documents folder. Every reported error is
             // written here before the error event is raised.
             System.IO.TextWriter tw = new System.IO.StreamWriter(Environment.GetFolderPath(Environment.SpecialFolder.Personal) + "\\SQLDumper.Engine.log", true);
-            tw.WriteLine(DateTime.Now + " - " + message + " -- " + ex + "");
+            tw.WriteLine(DateTime.Now + " - " + message + " -- " + exceptionMessage);
             tw.Close();
         }
 
@@ -1083,7 +1080,7 @@ namespace SQLDumper.Engine
         private void CallErrorEvent(string curObjectName, string programMessage, string exceptionMessage)
         {
             // Writes the log entry first, so errors are recorded even when no handler is attached.
-            this.ErrorMessage(exceptionMessage, curObjectName + ": " + programMessage);
+            this.WriteErrorLog(exceptionMessage, curObjectName + ": " + programMessage);
             if (this.OnDumpError != null) 
             {
                 this.OnDumpError(this, new Handlers.DumpErrorEventArgs(curObjectName + ": " + programMessage + Environment.NewLine + Utility.Embrace(exceptionMessage)));

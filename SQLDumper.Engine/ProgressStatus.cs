@@ -89,8 +89,8 @@ namespace SQLDumper.Engine
 		private bool CalculatePercentages()
 		{
 			bool hasChanges = false;
-			short lastG = this.CurrentGlobalPercentage;
-			short lastC = this.CurrentItemPercentage;
+			short lastGlobalPercentage = this.CurrentGlobalPercentage;
+			short lastItemPercentage = this.CurrentItemPercentage;
 
 			// A maximum of zero or less counts as done, which also avoids dividing by zero.
 			if (this.MaxGlobalValueExpected > 0)
@@ -121,8 +121,8 @@ namespace SQLDumper.Engine
 			if (this.CurrentItemPercentage == 100 && CurrentItemValue < MaxCurrentItemValueExpected)
 				this.CurrentItemPercentage = 99;
 
-			if (this.CurrentGlobalPercentage != lastG 
-				|| this.CurrentItemPercentage != lastC)
+			if (this.CurrentGlobalPercentage != lastGlobalPercentage 
+				|| this.CurrentItemPercentage != lastItemPercentage)
 					hasChanges = true;
 
 			return hasChanges;

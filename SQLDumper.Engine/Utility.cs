@@ -7,8 +7,7 @@ namespace SQLDumper.Engine
         internal static string Embrace(object strToEmbrace)
         {
             // Wraps a value in square brackets, for example "Orders" becomes "[Orders]".
-            string ret = "[" + Format.ToString(strToEmbrace) + "]";
-            return ret;
+            return "[" + Format.ToString(strToEmbrace) + "]";
         }
         /// <summary>
         /// Produces a blank line and then a comment line with the table name in backticks, to
@@ -35,9 +34,7 @@ namespace SQLDumper.Engine
             string productTitle,
             string productVersion)
         {
-            string script = "";
-
-            script = "/*"
+            string script = "/*"
                     + Environment.NewLine
                     + "\tSQL Server Dumper"
                     + Environment.NewLine
