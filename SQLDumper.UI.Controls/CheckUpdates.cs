@@ -90,18 +90,18 @@ namespace SQLDumper.UI.Controls
             stat1.Items[3].Status = StatusLabel.StatusItem.CurrentStatus.Waiting;
             this.Refresh();
 
-            HttpWebRequest Req_oHttpWebRequest;
-            HttpWebResponse Req_oHttpWebResponse;
+            HttpWebRequest request;
+            HttpWebResponse response;
             try
             {
                 Application.DoEvents();
-                Req_oHttpWebRequest = HttpWebRequest.Create(URL_CHECK_UPDATES) as HttpWebRequest;
-                Req_oHttpWebRequest.MaximumAutomaticRedirections = 4;
+                request = HttpWebRequest.Create(URL_CHECK_UPDATES) as HttpWebRequest;
+                request.MaximumAutomaticRedirections = 4;
                 // This value is in kilobytes, so response headers are limited to 4 KB.
-                Req_oHttpWebRequest.MaximumResponseHeadersLength = 4;
+                request.MaximumResponseHeadersLength = 4;
                 // The current Windows user's credentials are sent only if the server asks for
                 // authentication.
-                Req_oHttpWebRequest.Credentials = CredentialCache.DefaultCredentials;
+                request.Credentials = CredentialCache.DefaultCredentials;
             }
             catch (Exception ex)
             {
@@ -119,7 +119,7 @@ namespace SQLDumper.UI.Controls
             try
             {
                 Application.DoEvents();
-                Req_oHttpWebResponse = Req_oHttpWebRequest.GetResponse() as HttpWebResponse;
+                response = request.GetResponse() as HttpWebResponse;
             }
             catch (Exception ex)
             {
@@ -129,7 +129,7 @@ namespace SQLDumper.UI.Controls
                 return;
             }
             
-            Stream resStream = Req_oHttpWebResponse.GetResponseStream();
+            Stream resStream = response.GetResponseStream();
 
             stat1.Items[0].Status = StatusLabel.StatusItem.CurrentStatus.Success;
             stat1.Items[1].Status = StatusLabel.StatusItem.CurrentStatus.Success;
@@ -139,14 +139,14 @@ namespace SQLDumper.UI.Controls
             try
             {
                 Application.DoEvents();
-                StreamReader Res_OstreamReader = new StreamReader(resStream, Encoding.UTF8);
-                VersionPageInternet = new Version(Res_OstreamReader.ReadToEnd());
-                Req_oHttpWebResponse.Close();
-                Res_OstreamReader.Close();
+                StreamReader reader = new StreamReader(resStream, Encoding.UTF8);
+                VersionPageInternet = new Version(reader.ReadToEnd());
+                response.Close();
+                reader.Close();
             }
             catch (Exception ex)
             {
-                Req_oHttpWebResponse.Close();
+                response.Close();
                 ShowErrorMessage(ex.Message);
                 lbl_check_update.Text = Language.CheckUpdate_GettingInformation;
                 this.btnClosePanel.Enabled = true;

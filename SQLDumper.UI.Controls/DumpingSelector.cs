@@ -296,7 +296,7 @@ namespace SQLDumper.UI.Controls
         /// leaves the list empty and the options panel unchanged.
         /// </summary>
         private void FillColumns(List<Table> items, ListBox lstSelected,
-            System.Windows.Forms.CheckedListBox chkLisbBox, string tableName)
+            System.Windows.Forms.CheckedListBox chkColumns, string tableName)
         {
             Table tbSelected = Core.Commons.Find.Table(items, tableName);
             Column column = null;
@@ -308,20 +308,20 @@ namespace SQLDumper.UI.Controls
             // check.
             if (tbSelected.ID > 0)
             {
-                (chkLisbBox == chkColumnViewSelection ? txtTopView : txtTop).Text = tbSelected.Top.ToString();
-                chkLisbBox.Items.Clear();
+                (chkColumns == chkColumnViewSelection ? txtTopView : txtTop).Text = tbSelected.Top.ToString();
+                chkColumns.Items.Clear();
                 for (int i = 0, lenCols = tbSelected.Columns.Count; i < lenCols; i++)
                 {
                     column = tbSelected.Columns[i];
-                    chkLisbBox.Items.Add(column.Name, column.Checked);
+                    chkColumns.Items.Add(column.Name, column.Checked);
                     if (i == 0)
                     {
-                        chkLisbBox.SelectedIndex = 0;
-                        EnableColumnOptions(items, lstSelected, chkLisbBox);
+                        chkColumns.SelectedIndex = 0;
+                        EnableColumnOptions(items, lstSelected, chkColumns);
                     }
                 }
                 // Repainted as a whole: Mono can draw the last item added before its check mark is set.
-                chkLisbBox.Invalidate();
+                chkColumns.Invalidate();
             }
             fillingListBoxs = filling;
         }
@@ -344,7 +344,7 @@ namespace SQLDumper.UI.Controls
             for (int i = 0, leni = items.Count; i < leni; i++)
             {
                 items[i].Checked = true;
-                ResetColumsInfo(items[i]);
+                ResetColumnsInfo(items[i]);
             }
         }
 
@@ -365,7 +365,7 @@ namespace SQLDumper.UI.Controls
             if (itemFound.ID > 0)
             {
                 itemFound.Checked = false;
-                ResetColumsInfo(itemFound);
+                ResetColumnsInfo(itemFound);
             }
         }
 
@@ -488,7 +488,7 @@ namespace SQLDumper.UI.Controls
             return null;
         }
 
-        private void ResetColumsInfo(Table item)
+        private void ResetColumnsInfo(Table item)
         {
             for (int i = 0; i < item.Columns.Count; i++)
             {
@@ -606,33 +606,33 @@ namespace SQLDumper.UI.Controls
             this.gridViewCustomQueries.AutoGenerateColumns = false;
             this.gridViewCustomQueries.Columns.Clear();
 
-            System.Windows.Forms.DataGridViewTextBoxColumn ColumTableName = new System.Windows.Forms.DataGridViewTextBoxColumn();
-            ColumTableName.HeaderText = SQLDumper.UI.Resources.Language.DumpSelector_Grid_HeaderTablename;
-            ColumTableName.Name = "TableName";
-            ColumTableName.Width = 175;
-            ColumTableName.DataPropertyName = "TableName";
-            this.gridViewCustomQueries.Columns.Add(ColumTableName);
+            System.Windows.Forms.DataGridViewTextBoxColumn columnTableName = new System.Windows.Forms.DataGridViewTextBoxColumn();
+            columnTableName.HeaderText = SQLDumper.UI.Resources.Language.DumpSelector_Grid_HeaderTablename;
+            columnTableName.Name = "TableName";
+            columnTableName.Width = 175;
+            columnTableName.DataPropertyName = "TableName";
+            this.gridViewCustomQueries.Columns.Add(columnTableName);
 
-            System.Windows.Forms.DataGridViewTextBoxColumn ColumCustomQuery = new System.Windows.Forms.DataGridViewTextBoxColumn();
-            ColumCustomQuery.HeaderText = SQLDumper.UI.Resources.Language.DumpSelector_Grid_HeaderCustomQuery;
-            ColumCustomQuery.Name = "TSqlStatement";
-            ColumCustomQuery.Width = 425;
-            ColumCustomQuery.DataPropertyName = "TSqlStatement";
-            ColumCustomQuery.DefaultCellStyle.WrapMode = System.Windows.Forms.DataGridViewTriState.False;
-            this.gridViewCustomQueries.Columns.Add(ColumCustomQuery);
+            System.Windows.Forms.DataGridViewTextBoxColumn columnCustomQuery = new System.Windows.Forms.DataGridViewTextBoxColumn();
+            columnCustomQuery.HeaderText = SQLDumper.UI.Resources.Language.DumpSelector_Grid_HeaderCustomQuery;
+            columnCustomQuery.Name = "TSqlStatement";
+            columnCustomQuery.Width = 425;
+            columnCustomQuery.DataPropertyName = "TSqlStatement";
+            columnCustomQuery.DefaultCellStyle.WrapMode = System.Windows.Forms.DataGridViewTriState.False;
+            this.gridViewCustomQueries.Columns.Add(columnCustomQuery);
 
-            System.Windows.Forms.DataGridViewButtonColumn ColumEdit = new System.Windows.Forms.DataGridViewButtonColumn();
-            ColumEdit.HeaderText = SQLDumper.UI.Resources.Language.DumpSelector_Grid_HeaderAction;
-            ColumEdit.Width = 100;
-            ColumEdit.Text = SQLDumper.UI.Resources.Language.DumpSelector_Grid_Edit;
-            ColumEdit.UseColumnTextForButtonValue = true;
-            this.gridViewCustomQueries.Columns.Add(ColumEdit);
+            System.Windows.Forms.DataGridViewButtonColumn columnEdit = new System.Windows.Forms.DataGridViewButtonColumn();
+            columnEdit.HeaderText = SQLDumper.UI.Resources.Language.DumpSelector_Grid_HeaderAction;
+            columnEdit.Width = 100;
+            columnEdit.Text = SQLDumper.UI.Resources.Language.DumpSelector_Grid_Edit;
+            columnEdit.UseColumnTextForButtonValue = true;
+            this.gridViewCustomQueries.Columns.Add(columnEdit);
 
             // A new BindingSource on each call makes the grid show the current contents of the
             // list, since a List raises no change events after SqlQueries is edited.
-            System.Windows.Forms.BindingSource BindingSource = new System.Windows.Forms.BindingSource();
-            BindingSource.DataSource = sqlCustomQueries;
-            gridViewCustomQueries.DataSource = BindingSource;
+            System.Windows.Forms.BindingSource bindingSource = new System.Windows.Forms.BindingSource();
+            bindingSource.DataSource = sqlCustomQueries;
+            gridViewCustomQueries.DataSource = bindingSource;
         }
 
         /// <summary>
