@@ -55,7 +55,7 @@ namespace SQLDumper
             Preferences pref = new Preferences();
             // The defaults are written into the controls first and then copied into the template,
             // so both start out equal.
-            pref.FillDefaultSettings(ref configOptions1, ref dumpingScriptingOptions1, ref dumpingOptions1);
+            pref.FillStoredSettings(ref configOptions1, ref dumpingScriptingOptions1, ref dumpingOptions1);
             FillTemplateFromControls();
         }
 
@@ -157,8 +157,7 @@ namespace SQLDumper
 
         private void aboutToolStripMenuItem_Click(object sender, EventArgs e)
         {
-            AboutBox ab = new AboutBox();
-            OpenControl(ab);
+            OpenControl(new AboutBox());
         }
 
         private void preferencesToolStripMenuItem_Click(object sender, EventArgs e)
@@ -275,20 +274,17 @@ namespace SQLDumper
         /// </summary>
         private System.Version CurrentVersion()
         {
-            AboutBox a = new AboutBox();
-            return new System.Version(a.AssemblyVersion);
+            return new System.Version(new AboutBox().AssemblyVersion);
         }
 
         private string currentTitle()
         {
-            AboutBox a = new AboutBox();
-            return a.AssemblyTitle;
+            return new AboutBox().AssemblyTitle;
         }
 
         private string currentCopyright()
         {
-            AboutBox a = new AboutBox();
-            return a.AssemblyCopyright;
+            return new AboutBox().AssemblyCopyright;
         }
 
         /// <summary>
@@ -486,10 +482,8 @@ namespace SQLDumper
             {
                 processStatus1.ElapsedTime = s.ElapsedTime;
                 processStatus1.ItemName = s.CurrentItem;
-                // Percentages are truncated for the bars, e.g. 99.9 shows as 99, while the title
-                // shows the untruncated value.
-                processStatus1.ItemPercentage = (int)s.CurrentItemPercentage;
-                processStatus1.TotalPercentage = (int)s.CurrentGlobalPercentage;
+                processStatus1.ItemPercentage = s.CurrentItemPercentage;
+                processStatus1.TotalPercentage = s.CurrentGlobalPercentage;
                 this.Text = s.CurrentGlobalPercentage + " % - " + Language.Main_Title;
             }
         }
@@ -853,8 +847,8 @@ namespace SQLDumper
             // 
             this.dumpingScriptingOptions1.AlwaysInsertBrackets = false;
             this.dumpingScriptingOptions1.AlwaysInsertColumnName = false;
-            this.dumpingScriptingOptions1.ExecutingBehaviour = default(SQLDumper.Templates.ScriptingOptionsDef.ScriptingBehaviour);
-            this.dumpingScriptingOptions1.FileSizeType = default(SQLDumper.Core.Types.SizeType);
+            this.dumpingScriptingOptions1.ExecutingBehaviour = SQLDumper.Templates.ScriptingOptionsDef.ScriptingBehaviour.AddAllRecords;
+            this.dumpingScriptingOptions1.FileSizeType = SQLDumper.Core.Types.SizeType.MegaBytes;
             this.dumpingScriptingOptions1.HeaderIncludesExecutionDate = true;
             this.dumpingScriptingOptions1.IgnoreTimeInDateTime = false;
             this.dumpingScriptingOptions1.Location = new System.Drawing.Point(9, 318);
@@ -883,7 +877,7 @@ namespace SQLDumper
             this.dumpingOptions1.Name = "dumpingOptions1";
             this.dumpingOptions1.OutputDirPath = "";
             this.dumpingOptions1.OutputFileName = "";
-            this.dumpingOptions1.PredefinedEncoding = default(Bririvo.Core.Types.EncodingTypes);
+            this.dumpingOptions1.PredefinedEncoding = Bririvo.Core.Types.EncodingTypes.ANSIDefault;
             this.dumpingOptions1.Size = new System.Drawing.Size(807, 90);
             this.dumpingOptions1.TabIndex = 2;
             // 

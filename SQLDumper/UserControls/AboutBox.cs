@@ -24,7 +24,7 @@ namespace SQLDumper.UserControls
             lbCopyright.Text = AssemblyCopyright;
         }
 
-        private static Assembly Program
+        private static Assembly EntryAssembly
         {
             get { return Assembly.GetEntryAssembly() ?? typeof(AboutBox).Assembly; }
         }
@@ -33,21 +33,21 @@ namespace SQLDumper.UserControls
         {
             get
             {
-                AssemblyTitleAttribute title = (AssemblyTitleAttribute)Attribute.GetCustomAttribute(Program, typeof(AssemblyTitleAttribute));
-                return title != null && title.Title.Length > 0 ? title.Title : Program.GetName().Name;
+                AssemblyTitleAttribute title = (AssemblyTitleAttribute)Attribute.GetCustomAttribute(EntryAssembly, typeof(AssemblyTitleAttribute));
+                return title != null && title.Title.Length > 0 ? title.Title : EntryAssembly.GetName().Name;
             }
         }
 
         public string AssemblyVersion
         {
-            get { return Program.GetName().Version.ToString(); }
+            get { return EntryAssembly.GetName().Version.ToString(); }
         }
 
         public string AssemblyCopyright
         {
             get
             {
-                AssemblyCopyrightAttribute copyright = (AssemblyCopyrightAttribute)Attribute.GetCustomAttribute(Program, typeof(AssemblyCopyrightAttribute));
+                AssemblyCopyrightAttribute copyright = (AssemblyCopyrightAttribute)Attribute.GetCustomAttribute(EntryAssembly, typeof(AssemblyCopyrightAttribute));
                 return copyright != null ? copyright.Copyright : string.Empty;
             }
         }

@@ -34,14 +34,14 @@ namespace SQLDumper.UserControls
             // The update-check flag is read here and written in btnSave_Click only.
             // SetDefaultSettings never resets it.
             chkUpdatesAtStartup.Checked = SQLDumper.Properties.Settings.Default.CheckForUpdate;
-            FillDefaultSettings(ref configOp,
-                                ref dumpingScriptingOptions1,
-                                ref dumpingOptions1);
+            FillStoredSettings(ref configOp,
+                               ref dumpingScriptingOptions1,
+                               ref dumpingOptions1);
         }
 
         /// <summary>
         /// Copies every option shown by the child controls into the stored settings. A new option
-        /// must be added here, in SetDefaultSettings and in FillDefaultSettings together.
+        /// must be added here, in SetDefaultSettings and in FillStoredSettings together.
         /// </summary>
         private void btnSave_Click(object sender, EventArgs e)
         {
@@ -52,7 +52,7 @@ namespace SQLDumper.UserControls
 
             SQLDumper.Properties.Settings.Default.OneFileByTable          = dumpingScriptingOptions1.OneFileByTable;
             SQLDumper.Properties.Settings.Default.MaxFileSize             = dumpingScriptingOptions1.MaxFileSize;
-            // Enums are stored as integers and cast back in FillDefaultSettings, so renumbering
+            // Enums are stored as integers and cast back in FillStoredSettings, so renumbering
             // their members changes the meaning of values already saved.
             SQLDumper.Properties.Settings.Default.FileSizeType            = Convert.ToInt32(dumpingScriptingOptions1.FileSizeType);
             SQLDumper.Properties.Settings.Default.AlwaysInsertColumnName  = dumpingScriptingOptions1.AlwaysInsertColumnName;
@@ -142,38 +142,37 @@ namespace SQLDumper.UserControls
         #region Load Default Config MetodosDesenvolvidos
 
         /// <summary>
-        /// Despite its name, this reads the stored settings, not the defaults. The parameters
-        /// shadow the fields of the same name, so it fills whichever controls the caller passes.
-        /// Run passes this control's own.
+        /// Reads the stored settings into whichever controls the caller passes. Run passes this
+        /// control's own.
         /// </summary>
-        public void FillDefaultSettings(ref SQLDumper.UI.Controls.ConfigOptions configOp,
-                                               ref SQLDumper.UI.Controls.DumpingScriptingOptions dumpingScriptingOptions1,
-                                               ref SQLDumper.UI.Controls.DumpingOptions dumpingOptions1)
+        public void FillStoredSettings(ref SQLDumper.UI.Controls.ConfigOptions configOptions,
+                                               ref SQLDumper.UI.Controls.DumpingScriptingOptions scriptingOptions,
+                                               ref SQLDumper.UI.Controls.DumpingOptions outputOptions)
         {
-            configOp.EnableAcceleratorVersion = SQLDumper.Properties.Settings.Default.EnableAcceleratorVersion;
-            configOp.EnableProgressStatus = SQLDumper.Properties.Settings.Default.EnableProgressStatus;
-            configOp.FlushBufferFrequency = SQLDumper.Properties.Settings.Default.FlushBufferFrequency;
+            configOptions.EnableAcceleratorVersion = SQLDumper.Properties.Settings.Default.EnableAcceleratorVersion;
+            configOptions.EnableProgressStatus = SQLDumper.Properties.Settings.Default.EnableProgressStatus;
+            configOptions.FlushBufferFrequency = SQLDumper.Properties.Settings.Default.FlushBufferFrequency;
 
-            dumpingScriptingOptions1.OneFileByTable = SQLDumper.Properties.Settings.Default.OneFileByTable;
-            dumpingScriptingOptions1.MaxFileSize = SQLDumper.Properties.Settings.Default.MaxFileSize;
+            scriptingOptions.OneFileByTable = SQLDumper.Properties.Settings.Default.OneFileByTable;
+            scriptingOptions.MaxFileSize = SQLDumper.Properties.Settings.Default.MaxFileSize;
             // A stored integer with no matching member is cast without error and yields an unnamed
             // enum value.
-            dumpingScriptingOptions1.FileSizeType = (Core.Types.SizeType)SQLDumper.Properties.Settings.Default.FileSizeType;
-            dumpingScriptingOptions1.AlwaysInsertColumnName = SQLDumper.Properties.Settings.Default.AlwaysInsertColumnName;
-            dumpingScriptingOptions1.SortTable = SQLDumper.Properties.Settings.Default.SortTable;
-            dumpingScriptingOptions1.HeaderIncludesExecutionDate = SQLDumper.Properties.Settings.Default.HeaderIncludesExecutionDate;
-            dumpingScriptingOptions1.ExecutingBehaviour = (Entities.ScriptingOptionsDef.ScriptingBehaviour)SQLDumper.Properties.Settings.Default.ExecutingBehaviour;
-            dumpingScriptingOptions1.SetIdentityOnOff = SQLDumper.Properties.Settings.Default.SetIdentityOnOff;
-            dumpingScriptingOptions1.SetNoCountOnOption = SQLDumper.Properties.Settings.Default.SetNoCountOnOption;
-            dumpingScriptingOptions1.IgnoreTimeInDateTime = SQLDumper.Properties.Settings.Default.IgnoreTimeInDateTime;
-            dumpingScriptingOptions1.AlwaysInsertBrackets = SQLDumper.Properties.Settings.Default.AlwaysInsertBrackets;
-            dumpingScriptingOptions1.SetGOEachNStatements = SQLDumper.Properties.Settings.Default.SetGOEachNStatements;
+            scriptingOptions.FileSizeType = (Core.Types.SizeType)SQLDumper.Properties.Settings.Default.FileSizeType;
+            scriptingOptions.AlwaysInsertColumnName = SQLDumper.Properties.Settings.Default.AlwaysInsertColumnName;
+            scriptingOptions.SortTable = SQLDumper.Properties.Settings.Default.SortTable;
+            scriptingOptions.HeaderIncludesExecutionDate = SQLDumper.Properties.Settings.Default.HeaderIncludesExecutionDate;
+            scriptingOptions.ExecutingBehaviour = (Entities.ScriptingOptionsDef.ScriptingBehaviour)SQLDumper.Properties.Settings.Default.ExecutingBehaviour;
+            scriptingOptions.SetIdentityOnOff = SQLDumper.Properties.Settings.Default.SetIdentityOnOff;
+            scriptingOptions.SetNoCountOnOption = SQLDumper.Properties.Settings.Default.SetNoCountOnOption;
+            scriptingOptions.IgnoreTimeInDateTime = SQLDumper.Properties.Settings.Default.IgnoreTimeInDateTime;
+            scriptingOptions.AlwaysInsertBrackets = SQLDumper.Properties.Settings.Default.AlwaysInsertBrackets;
+            scriptingOptions.SetGOEachNStatements = SQLDumper.Properties.Settings.Default.SetGOEachNStatements;
 
-            dumpingOptions1.CustomOutputFileName = SQLDumper.Properties.Settings.Default.CustomOutputFileName;
-            dumpingOptions1.Encoding = SQLDumper.Properties.Settings.Default.Encoding;
-            dumpingOptions1.OutputDirPath = SQLDumper.Properties.Settings.Default.OutputDirPath;
-            dumpingOptions1.OutputFileName = SQLDumper.Properties.Settings.Default.OutputFileName;
-            dumpingOptions1.PredefinedEncoding = (Bririvo.Core.Types.EncodingTypes)SQLDumper.Properties.Settings.Default.PredefinedEncoding;
+            outputOptions.CustomOutputFileName = SQLDumper.Properties.Settings.Default.CustomOutputFileName;
+            outputOptions.Encoding = SQLDumper.Properties.Settings.Default.Encoding;
+            outputOptions.OutputDirPath = SQLDumper.Properties.Settings.Default.OutputDirPath;
+            outputOptions.OutputFileName = SQLDumper.Properties.Settings.Default.OutputFileName;
+            outputOptions.PredefinedEncoding = (Bririvo.Core.Types.EncodingTypes)SQLDumper.Properties.Settings.Default.PredefinedEncoding;
         }
 
         #endregion
