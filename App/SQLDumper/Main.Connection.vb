@@ -44,7 +44,7 @@ Partial Public Class Main
 
     ''' <summary>
     ''' Connects with the form's fields to database, or when it is empty to the database named in
-    ''' txtDBName (or picked in cmb_db), and lists the tables and views into htable, hViews and
+    ''' txtDBName (or picked in cmb_db), and lists the tables and views into loadedTables, loadedViews and
     ''' the lists. On failure the reason is shown in the status line and False is returned.
     ''' </summary>
     Private Function TryConnect(ByVal database As String) As Boolean
@@ -75,8 +75,8 @@ Partial Public Class Main
         chklist.Items.Clear()
         chklist_view.Items.Clear()
         Try
-            htable = ListObjects(Dumper.Database.DBQuerys.GetAllTables(DB_Connection.ServerVersion), Core.Types.TableType.Table, lst_tabelas)
-            hViews = ListObjects(Dumper.Database.DBQuerys.GetViews(DB_Connection.ServerVersion), Core.Types.TableType.View, lst_views)
+            loadedTables = ListObjects(Dumper.Database.DBQuerys.GetAllTables(DB_Connection.ServerVersion), Core.Types.TableType.Table, lst_tabelas)
+            loadedViews = ListObjects(Dumper.Database.DBQuerys.GetViews(DB_Connection.ServerVersion), Core.Types.TableType.View, lst_views)
         Catch ex As Exception
             DB_Connection.CloseConnection()
             DisplayInfo(ex.Message, True, False)
@@ -126,14 +126,14 @@ Partial Public Class Main
     ''' when there is none.
     ''' </summary>
     Private Function FindTableInfo(ByVal tableName As String) As Core.Structure.Table
-        For Each tbl As Core.Structure.Table In htable
+        For Each tbl As Core.Structure.Table In loadedTables
             If Core.Commons.Filter.UnsetBrackets(tbl.BigName) = tableName Then Return tbl
         Next
         Return New Core.Structure.Table()
     End Function
 
     Private Function FindViewInfo(ByVal viewName As String) As Core.Structure.Table
-        For Each view As Core.Structure.Table In hViews
+        For Each view As Core.Structure.Table In loadedViews
             If Core.Commons.Filter.UnsetBrackets(view.BigName) = viewName Then Return view
         Next
         Return New Core.Structure.Table()

@@ -38,18 +38,17 @@ Partial Public Class Main
                         _useDB_Txtbox = True
                         txt_user.Text = String.Empty
                         txt_password.Text = String.Empty
-                        ' Index 1 matches AuthenticationMethod.Windows, so no login or password is
-                        ' read.
-                        If cmb_auth_method.SelectedIndex = 1 Then  ' Is Windows Authentication 
+                        ' Windows authentication reads no login or password.
+                        If cmb_auth_method.SelectedIndex = Dumper.Types.AuthenticationMethod.Windows Then
                             ok = TryConnect("")
                         Else
-                            Dim key As Encryption64
-                            key = New Encryption64
+                            Dim encryption As Encryption64
+                            encryption = New Encryption64
                             ' Login and password are stored as Base64 text encrypted with ENC_KEY
                             ' and are decrypted before TryConnect uses them.
-                            txt_user.Text = key.DecryptFromBase64String(LoadItemData(XMLElem, "login"), ENC_KEY)
-                            txt_password.Text = key.DecryptFromBase64String(LoadItemData(XMLElem, "password"), ENC_KEY)
-                            key = Nothing
+                            txt_user.Text = encryption.DecryptFromBase64String(LoadItemData(XMLElem, "login"), ENC_KEY)
+                            txt_password.Text = encryption.DecryptFromBase64String(LoadItemData(XMLElem, "password"), ENC_KEY)
+                            encryption = Nothing
                             ok = TryConnect("")
                         End If
                     End If
@@ -72,7 +71,7 @@ Partial Public Class Main
 
                 XMLElem = root.Item("data")
                 If XMLElem.HasChildNodes Then
-                    Dim Item As XmlNode
+                    Dim node As XmlNode
                     Dim attr As XmlAttribute
                     Dim mytable As Core.Structure.Table
                     Dim mycolumn As Core.Structure.Column
@@ -80,10 +79,10 @@ Partial Public Class Main
 
                     '**** Tables ****
                     If XMLElem.Item("tables").HasChildNodes Then
-                        For Each Item In XMLElem.Item("tables").ChildNodes
+                        For Each node In XMLElem.Item("tables").ChildNodes
                             ' The first attribute of each node is taken as the object name,
                             ' whatever that attribute is called.
-                            attr = Item.Attributes(0)
+                            attr = node.Attributes(0)
                             mytable = FindTableInfo(Core.Commons.Filter.UnsetBrackets(attr.Value))
                             ' Only entries with an ID above zero are restored; other names are
                             ' skipped.
@@ -95,9 +94,9 @@ Partial Public Class Main
                                 For Each mycolumn In mytable.Columns
                                     mycolumn.Checked = False
                                 Next
-                                If IsNothing(Item.Item("columns")) = False Then
-                                    If Item.Item("columns").HasChildNodes Then
-                                        For Each child In Item.Item("columns").ChildNodes
+                                If IsNothing(node.Item("columns")) = False Then
+                                    If node.Item("columns").HasChildNodes Then
+                                        For Each child In node.Item("columns").ChildNodes
                                             mycolumn = mytable.FindColumn(child.InnerText)
                                             mycolumn.Checked = True
                                         Next
@@ -109,18 +108,18 @@ Partial Public Class Main
                     '**** Views ****
 
                     If XMLElem.Item("views").HasChildNodes Then
-                        For Each Item In XMLElem.Item("views").ChildNodes
+                        For Each node In XMLElem.Item("views").ChildNodes
                             ' Views follow the same rules as tables above.
-                            attr = Item.Attributes(0)
+                            attr = node.Attributes(0)
                             mytable = FindViewInfo(Core.Commons.Filter.UnsetBrackets(attr.Value))
                             If mytable.ID > 0 Then
                                 mytable.Checked = True
                                 For Each mycolumn In mytable.Columns
                                     mycolumn.Checked = False
                                 Next
-                                If IsNothing(Item.Item("columns")) = False Then
-                                    If Item.Item("columns").HasChildNodes Then
-                                        For Each child In Item.Item("columns").ChildNodes
+                                If IsNothing(node.Item("columns")) = False Then
+                                    If node.Item("columns").HasChildNodes Then
+                                        For Each child In node.Item("columns").ChildNodes
                                             mycolumn = mytable.FindColumn(child.InnerText)
                                             mycolumn.Checked = True
                                         Next
@@ -178,10 +177,10 @@ Partial Public Class Main
     ''' Returns the inner text of the named child. Returns an empty string when the child is missing
     ''' or reading it fails.
     ''' </summary>
-    Private Function LoadItemData(ByVal Obj As XmlElement, ByVal Elem As String) As String
+    Private Function LoadItemData(ByVal parent As XmlElement, ByVal childName As String) As String
         Try
-            If IsNothing(Obj.Item(Elem)) = False Then
-                Return Obj.Item(Elem).InnerText
+            If IsNothing(parent.Item(childName)) = False Then
+                Return parent.Item(childName).InnerText
             End If
         Catch
         End Try
@@ -194,7 +193,7 @@ Partial Public Class Main
     Function LoadAttrValue(ByVal elem As XmlElement, ByVal AttrName As String) As String
         Try
             If IsNothing(elem.Attributes(AttrName)) = False Then
-                LoadAttrValue = CStr(elem.Attributes(AttrName).Value)
+                LoadAttrValue = elem.Attributes(AttrName).Value
             Else
                 LoadAttrValue = ""
             End If
@@ -220,30 +219,30 @@ Partial Public Class Main
 
             ' The loop walks backwards so that RemoveAt does not shift items not yet visited.
             ' Items are therefore added in reverse order.
-            Dim lst_count As Integer = lst_tabelas.Items.Count() - 1
+            Dim index As Integer = lst_tabelas.Items.Count() - 1
             Dim item As String
             Dim table As Core.Structure.Table
-            While lst_count >= 0
-                item = CStr(lst_tabelas.Items(lst_count))
+            While index >= 0
+                item = CStr(lst_tabelas.Items(index))
                 table = FindTableInfo(item)
                 If table.Checked = True Then
-                    lst_tabelas.Items.RemoveAt(lst_count)
+                    lst_tabelas.Items.RemoveAt(index)
                     lst_final.Items.Add(item)
                     FillColumns(item)
                 End If
-                lst_count -= 1
+                index -= 1
             End While
 
-            lst_count = lst_views.Items.Count() - 1
-            While lst_count >= 0
-                item = CStr(lst_views.Items(lst_count))
+            index = lst_views.Items.Count() - 1
+            While index >= 0
+                item = CStr(lst_views.Items(index))
                 table = FindViewInfo(item)
                 If table.Checked = True Then
-                    lst_views.Items.RemoveAt(lst_count)
+                    lst_views.Items.RemoveAt(index)
                     lst_v_final.Items.Add(item)
                     FillViewColumns(item)
                 End If
-                lst_count -= 1
+                index -= 1
             End While
 
         Catch
@@ -290,8 +289,8 @@ Partial Public Class Main
                 ' This limit is in kilobytes, so response headers may be up to 4 KB.
                 MyRequest.MaximumResponseHeadersLength = 4
                 MyRequest.Credentials = CredentialCache.DefaultCredentials
-            Catch exeptionErr As Exception
-                ShowErrorMessage(exeptionErr.Message)
+            Catch ex As Exception
+                ShowErrorMessage(ex.Message)
                 lbl_check_update.Text = "Failed Connection to http://www.bririvo.example/ site. "
                 btnClosePanel.Enabled = True
                 Exit Sub
@@ -306,8 +305,8 @@ Partial Public Class Main
             Try
                 Application.DoEvents()
                 MyWebResponse = CType(MyRequest.GetResponse(), HttpWebResponse)
-            Catch exeptionErr As Exception
-                ShowErrorMessage(exeptionErr.Message)
+            Catch ex As Exception
+                ShowErrorMessage(ex.Message)
                 lbl_check_update.Text = "Downloading from http://www.bririvo.example/ failed. "
                 btnClosePanel.Enabled = True
                 Exit Sub
@@ -328,9 +327,9 @@ Partial Public Class Main
                 AvailableVersion = objReader.ReadToEnd
                 MyWebResponse.Close()
                 objReader.Close()
-            Catch exeptionErr As Exception
+            Catch ex As Exception
                 MyWebResponse.Close()
-                ShowErrorMessage(exeptionErr.Message)
+                ShowErrorMessage(ex.Message)
                 lbl_check_update.Text = "Receiving info failed."
                 btnClosePanel.Enabled = True
                 Exit Sub
@@ -362,8 +361,8 @@ Partial Public Class Main
                 Application.DoEvents()
                 lbl_check_update.Text = AvailableVersion
                 lbl_check_update.ForeColor = Color.Green
-            Catch exeptionErr As Exception
-                ShowErrorMessage(exeptionErr.Message)
+            Catch ex As Exception
+                ShowErrorMessage(ex.Message)
                 lbl_check_update.Text = "Cannot check updates"
                 btnClosePanel.Enabled = True
                 Exit Sub
@@ -503,8 +502,8 @@ Partial Public Class Main
 
         txt_datasource.Enabled = True
         cmb_auth_method.Enabled = True
-        ' Credential fields are re-enabled only for SQL Server authentication, index 0.
-        If cmb_auth_method.SelectedIndex = 0 Then
+        ' Credential fields are re-enabled only for SQL Server authentication.
+        If cmb_auth_method.SelectedIndex = Dumper.Types.AuthenticationMethod.SQLServer Then
             txt_password.Enabled = True
             txt_user.Enabled = True
         End If

@@ -134,11 +134,11 @@ Partial Public Class Main
     Private Const ENC_KEY As String = "YOUR_ENCRYPTION_KEY"
 
     ''' <summary>
-    ''' ArrayList items are typed as Object, so every read from hViews or htable needs a cast back
+    ''' ArrayList items are typed as Object, so every read from loadedViews or loadedTables needs a cast back
     ''' to the stored type.
     ''' </summary>
-    Private hViews As ArrayList
-    Private htable As ArrayList
+    Private loadedViews As ArrayList
+    Private loadedTables As ArrayList
 
     'Global Variables
     Private g_msg_count As Long

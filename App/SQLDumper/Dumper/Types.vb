@@ -18,7 +18,7 @@ Public Class Types
     End Enum
 
     ''' <summary>
-    ''' These values match cmb_auth_method indices; Main tests 0 and 1 directly.
+    ''' These values match cmb_auth_method indices.
     ''' </summary>
     Public Enum AuthenticationMethod As Integer
         SQLServer = 0

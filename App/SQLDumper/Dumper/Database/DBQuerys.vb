@@ -117,7 +117,7 @@ Namespace SQLDumper.Dumper.Database
         Public Shared Function GetOrderedTables(ByVal XmlIds As String) As String
             ' Single quotes in XmlIds are doubled so the XML stays one string literal inside the
             ' batch.
-            Dim s As String = _
+            Return _
              "declare @xml_hndl int " & vbCrLf & _
                     "exec sp_xml_preparedocument @xml_hndl OUTPUT, '" & Replace(XmlIds, "'", "''") & "'" & vbCrLf & _
                     "declare @tbl_selected TABLE(table_id int)" & vbCrLf & _
@@ -390,8 +390,6 @@ Namespace SQLDumper.Dumper.Database
                             vbCrLf & _
                     "SELECT t.*,st.name as 'name_type', sc.name as 'name_column', colorder, t.id, tc.CONSTRAINT_TYPE FROM @tbl t INNER JOIN syscolumns sc ON t.id = sc.id INNER JOIN systypes st ON sc.xtype = st.xtype AND sc.xusertype = st.xusertype LEFT OUTER JOIN INFORMATION_SCHEMA.CONSTRAINT_COLUMN_USAGE ccu ON sc.name = ccu.COLUMN_NAME AND OBJECT_NAME(sc.id) = ccu.TABLE_NAME LEFT OUTER JOIN INFORMATION_SCHEMA.TABLE_CONSTRAINTS tc ON tc.CONSTRAINT_NAME = ccu.CONSTRAINT_NAME AND tc.TABLE_NAME = ccu.TABLE_NAME ORDER BY order_id ASC, t.name ASC,sc.colorder" & vbCrLf & _
                             vbCrLf
-
-            Return s
         End Function
 
         ''' <summary>
@@ -399,21 +397,19 @@ Namespace SQLDumper.Dumper.Database
         ''' text, not its result. Every item must be a Core.Structure.Table. Any error is shown in a
         ''' message box and "" is returned, so callers must treat an empty string as failure.
         ''' </summary>
-        Public Shared Function SortTableSequence(ByVal chkTable As ArrayList) As String
+        Public Shared Function SortTableSequence(ByVal checkedTables As ArrayList) As String
             Dim XmlItemList As New Core.Structure.XmlItemList
 
             Try
-                ' The loop runs from 1 to Count and reads chkTable(i - 1), so an empty list adds
-                ' no items.
-                For i As Integer = 1 To chkTable.Count
-                    Dim tbl As Core.Structure.Table = CType(chkTable(i - 1), Core.Structure.Table)
+                ' The loop runs from 1 to Count and reads checkedTables(i - 1), so an empty list
+                ' adds no items.
+                For i As Integer = 1 To checkedTables.Count
+                    Dim tbl As Core.Structure.Table = CType(checkedTables(i - 1), Core.Structure.Table)
                     XmlItemList.AddItem(tbl.ID.ToString)
                 Next
 
                 XmlItemList.NoMoreItems()
-                Dim return_tbls As String = GetOrderedTables(XmlItemList.ToString)
-
-                Return return_tbls
+                Return GetOrderedTables(XmlItemList.ToString)
             Catch ex As Exception
                 MessageBox.Show(ex.Message)
             End Try

@@ -10,7 +10,7 @@ Namespace SQLDumper.Dumper.Database
     Public Class DBReader
         Private _sqldatareader As SqlDataReader
         Private _oledbdatareader As OleDbDataReader
-        Private _odbcaatareader As OdbcDataReader
+        Private _odbcdatareader As OdbcDataReader
 
         Private _Provider As Types.Providers
 
@@ -25,7 +25,7 @@ Namespace SQLDumper.Dumper.Database
         End Sub
 
         Public Sub New(ByVal DataReader As OdbcDataReader)
-            _odbcaatareader = DataReader
+            _odbcdatareader = DataReader
             _Provider = Types.Providers.ODBC
         End Sub
 
@@ -47,7 +47,7 @@ Namespace SQLDumper.Dumper.Database
                 Case Types.Providers.OLEDB
                     Return _oledbdatareader.Read()
                 Case Types.Providers.ODBC
-                    Return _odbcaatareader.Read()
+                    Return _odbcdatareader.Read()
             End Select
         End Function
 
@@ -62,7 +62,7 @@ Namespace SQLDumper.Dumper.Database
                 Case Types.Providers.OLEDB
                     Return _oledbdatareader.Item(i)
                 Case Types.Providers.ODBC
-                    Return _odbcaatareader.Item(i)
+                    Return _odbcdatareader.Item(i)
             End Select
             Return New Object
         End Function
@@ -77,7 +77,7 @@ Namespace SQLDumper.Dumper.Database
                 Case Types.Providers.OLEDB
                     Return _oledbdatareader.Item(name)
                 Case Types.Providers.ODBC
-                    Return _odbcaatareader.Item(name)
+                    Return _odbcdatareader.Item(name)
             End Select
             Return New Object
         End Function
@@ -89,7 +89,7 @@ Namespace SQLDumper.Dumper.Database
                 Case Types.Providers.OLEDB
                     Return _oledbdatareader.HasRows
                 Case Types.Providers.ODBC
-                    Return _odbcaatareader.HasRows
+                    Return _odbcdatareader.HasRows
             End Select
         End Function
 
@@ -100,7 +100,7 @@ Namespace SQLDumper.Dumper.Database
                 Case Types.Providers.OLEDB
                     Return _oledbdatareader.FieldCount
                 Case Types.Providers.ODBC
-                    Return _odbcaatareader.FieldCount
+                    Return _odbcdatareader.FieldCount
             End Select
         End Function
 
@@ -115,7 +115,7 @@ Namespace SQLDumper.Dumper.Database
                 Case Types.Providers.OLEDB
                     _oledbdatareader.Close()
                 Case Types.Providers.ODBC
-                    _odbcaatareader.Close()
+                    _odbcdatareader.Close()
             End Select
         End Sub
 
